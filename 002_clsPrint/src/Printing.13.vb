@@ -1,10 +1,4 @@
 Partial Public Class Printing
-    Private Const OPOS_RefreshCommand As String = ChrW(27) & "|N"
-    Private Const OPOS_RightAlign As String = ChrW(27) & "|rA"
-    Private Const OPOS_CenterAlign As String = ChrW(27) & "|cA"
-    Private Const OPOS_FontBold As String = ChrW(27) & "|bC"
-    Private Const OPOS_FontDblWidth As String = ChrW(27) & "|2C"
-    Private Const OPOS_CutCommand As String = ChrW(27) & "|fP"
 
 #Region "Credit Print"
 

@@ -16,7 +16,6 @@ Partial Public Class Printing
     ''' UnifiedPOS escape sequence ESC|N, which returns the printer to normal print
     ''' characteristics. It clears bold and similar attributes left on by the heading text.
     ''' </summary>
-    Private Const OPOS_RefreshCommand As String = Chr(27) & "|N"
 
 #End Region
 

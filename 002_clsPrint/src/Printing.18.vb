@@ -7,7 +7,6 @@ Partial Public Class Printing
     ''' <summary>
     ''' ESC|N is the UnifiedPOS escape sequence that restores normal print characteristics.
     ''' </summary>
-    Private Const OPOS_RefreshCommand As String = Chr(27) & "|N"
 #End Region
 
     Private Function ServiceTicketCaption(ByVal iDriverType As Integer, ByVal bIsCondensed As Boolean) As String

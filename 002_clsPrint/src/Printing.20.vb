@@ -19,11 +19,6 @@ Partial Public Class Printing
     ''' UnifiedPOS printer escape sequences (ESC then "|..."), substituted for the &lt;OPOS_...&gt;
     ''' template tokens.
     ''' </summary>
-    Const OPOS_RefreshCommand = ChrW(27) & "|N"
-    Const OPOS_RightAlign = ChrW(27) & "|rA"
-    Const OPOS_CenterAlign = ChrW(27) & "|cA"
-    Const OPOS_FontBold = ChrW(27) & "|bC"
-    Const OPOS_FontDblWidth = ChrW(27) & "|2C"
 
 #End Region
 
@@ -130,7 +125,7 @@ Partial Public Class Printing
         If CashDevice Is Nothing Then
             iOpenDrawer = 654
             POSEx = New PosExplorer()
-            CashDevice = POSEx.GetDevice(DeviceType.CashDrawer, strTempCashDrawerName)
+            CashDevice = POSEx.GetDevice(Microsoft.PointOfService.DeviceType.CashDrawer, strTempCashDrawerName)
 
             If Not (CashDevice Is Nothing) Then
                 CashDrawer = DirectCast(POSEx.CreateInstance(CashDevice), Microsoft.PointOfService.CashDrawer)

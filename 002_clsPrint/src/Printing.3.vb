@@ -20,29 +20,6 @@ Partial Public Class Printing
 
     #End Region
 
-    ''' <summary>
-    ''' These are escape sequences for OPOS devices, sent as text inside the printed data.
-    ''' </summary>
-    Private Const OPOS_RefreshCommand As String = Chr(27) + "|N"
-    Private Const OPOS_LeftAlign As String = Chr(27) + "|lA"
-    Private Const OPOS_RightAlign As String = Chr(27) + "|rA"
-    Private Const OPOS_CenterAlign As String = Chr(27) + "|cA"
-    Private Const OPOS_FontBold As String = Chr(27) + "|bC"
-    Private Const OPOS_FontDblWidth As String = Chr(27) + "|2C"
-
-    Private Shared rsOPOS_Value As DataSet
-    ''' <summary>
-    ''' This holds the shared device rows, which SetDeviceVariable consults before querying
-    ''' OPOSMaster.
-    ''' </summary>
-    Public Shared Property rsOPOS As DataSet
-        Get
-            Return rsOPOS_Value
-        End Get
-        Set(ByVal value As DataSet)
-            rsOPOS_Value = value
-        End Set
-    End Property
 
     Private Sub UpdateHashTable()
 
@@ -209,13 +186,13 @@ Partial Public Class Printing
                 iTotalNoOfLines = DeviceDataSet.Tables(0).Rows(0)("LDNoOfLine")
                 iTotalNoOfCharacter = DeviceDataSet.Tables(0).Rows(0)("LDNoOfCharacter")
             Else
-                log4net.logger.Log(My.Resources.clsPrint.NoDevicefound & " '" & printer & "'" & vbNewLine & My.Resources.clsPrint.PleaseCheckDeviceName, LogType.Errors)
+                log4net1.logger.Log(My.Resources.clsPrint.NoDevicefound & " '" & printer & "'" & vbNewLine & My.Resources.clsPrint.PleaseCheckDeviceName, LogType.Errors)
             End If
         Catch ex As Exception
             ' Any failure lands here with the same "not found" message, including a DBNull value
             ' in one of the columns above. Fields assigned before the failing column keep their
             ' new values.
-            log4net.logger.Log(My.Resources.clsPrint.NoDevicefound & " '" & printer & "'" & vbNewLine & My.Resources.clsPrint.PleaseCheckDeviceName, LogType.Errors)
+            log4net1.logger.Log(My.Resources.clsPrint.NoDevicefound & " '" & printer & "'" & vbNewLine & My.Resources.clsPrint.PleaseCheckDeviceName, LogType.Errors)
         End Try
     End Sub
 

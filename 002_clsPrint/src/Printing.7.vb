@@ -15,7 +15,7 @@ Partial Public Class Printing
         If dataset.Tables(0).Rows.Count = 0 Then Exit Sub
 
         If ServerLocation Is Nothing Then
-            DisplayMessage(My.Resources.SyveRioGenerated, "", My.Resources.InvalidPath, mdlStandard.MessageBoxType.fusExitOnly, "", True, 0, mdlStandard.MessageFocusButton.fus1stButton)
+            DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, "", My.Resources.clsPrint.InvalidPath, mdlStandard.MessageBoxType.fusExitOnly, "", True, 0, mdlStandard.MessageFocusButton.fus1stButton)
             Exit Sub
         End If
 
@@ -475,7 +475,7 @@ NextRecord:
 
         Catch ex As Exception
             ' Any error is shown as a message and not rethrown. Tags already sent stay printed.
-            DisplayMessage(My.Resources.SyveRioGenerated, "", ex.Message, mdlStandard.MessageBoxType.fusOKOnly, "", True, 0, mdlStandard.MessageFocusButton.fus1stButton)
+            DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, "", ex.Message, mdlStandard.MessageBoxType.fusOKOnly, "", True, 0, mdlStandard.MessageFocusButton.fus1stButton)
         End Try
     End Sub
 

@@ -14,7 +14,6 @@ Partial Public Class Printing
 
 #Region " Variables for OPOS "
     ' || delimited Command for OPOS
-    Private Const OPOS_RefreshCommand As String = ChrW(27) & "|N"
 
 #End Region
 

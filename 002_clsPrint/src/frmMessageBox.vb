@@ -47,6 +47,15 @@ Public Class frmMessageBox
 
     End Sub
 
+    ''' <summary>
+    ''' Keeps the outline and the title area that Paint draws in step with the form's size.
+    ''' </summary>
+    Private Sub frmMessageBox_Resize(sender As Object, e As System.EventArgs)
+        clientRect = New Rectangle(0, 0, ClientSize.Width - borderWidth, ClientSize.Height - borderWidth)
+        titleRect = New Rectangle(borderWidth + 4, borderWidth + 4, ClientSize.Width - 2 * (borderWidth + 4), Font.Height + 4)
+        Invalidate()
+    End Sub
+
     Private Sub frmMessageBox_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Using b As Brush = New SolidBrush(Me.ForeColor)
             ' Draws Me.Text, which is set at the end of Shown.

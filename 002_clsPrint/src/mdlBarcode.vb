@@ -723,7 +723,7 @@ NewBarcodeProcess:
         iNoOfCopies = 0
         Exit Sub
 ErrHandeler:
-        Select Case DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, , "New Label Print" & vbCrLf & "-" & Err.Description, MessageBoxType.fusAbortRetryIgnore)
+        Select Case DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, "", "New Label Print" & vbCrLf & "-" & Err.Description, MessageBoxType.fusAbortRetryIgnore)
             Case fusMessageBoxResult.fusAbort
                 ClearAllVariables()
                 Exit Sub
@@ -1014,7 +1014,7 @@ NewBarcodeProcess:
 
         Exit Sub
 ErrHandeler:
-        Select Case DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, , "New Label Print" & vbCrLf & "-" & Err.Description, MessageBoxType.fusAbortRetryIgnore)
+        Select Case DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, "", "New Label Print" & vbCrLf & "-" & Err.Description, MessageBoxType.fusAbortRetryIgnore)
             Case fusMessageBoxResult.fusAbort
                 ClearAllVariables()
                 Exit Sub
@@ -1426,7 +1426,7 @@ ErrHandeler:
                 If lngLineNumber <> 0 Then
                     ReadBarocodeFormatFile(Const_EndProductBarcodeIni)
                 Else
-                    DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, , "Format Not Found", MessageBoxType.fusOKOnly)
+                    DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, "", "Format Not Found", MessageBoxType.fusOKOnly)
                     Return 0
                 End If
 
@@ -1436,7 +1436,7 @@ ErrHandeler:
                 If lngLineNumber <> 0 Then
                     ReadBarocodeFormatFile(Const_EndPurchaseBarcodeIni)
                 Else
-                    DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, , "Format Not Found", MessageBoxType.fusOKOnly)
+                    DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, "", "Format Not Found", MessageBoxType.fusOKOnly)
                     Return 0
                 End If
 
@@ -1446,7 +1446,7 @@ ErrHandeler:
                 If lngLineNumber <> 0 Then
                     ReadBarocodeFormatFile(Const_EndCRMBarcodeIni)
                 Else
-                    DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, , "Format Not Found", MessageBoxType.fusOKOnly)
+                    DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, "", "Format Not Found", MessageBoxType.fusOKOnly)
                     Return 0
                 End If
 
@@ -1457,7 +1457,7 @@ ErrHandeler:
                 If lngLineNumber <> 0 Then
                     ReadBarocodeFormatFile(Const_EndFTBarcodeIni)
                 Else
-                    DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, , "Format Not Found", MessageBoxType.fusOKOnly)
+                    DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, "", "Format Not Found", MessageBoxType.fusOKOnly)
                     Return 0
                 End If
 
@@ -1617,7 +1617,7 @@ ErrHandeler:
                         InitBarcodePrinter(ds, iRateChange)
                     End If
                 Else
-                    DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, , "No Barcode Printer Found" & vbCrLf & "Create Printer From Printer Configuration AND attach it with station from station setup", MessageBoxType.fusOKOnly)
+                    DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, "", "No Barcode Printer Found" & vbCrLf & "Create Printer From Printer Configuration AND attach it with station from station setup", MessageBoxType.fusOKOnly)
                 End If
         End Select
         ds = Nothing
@@ -2040,7 +2040,7 @@ ErrHandeler:
         ClearAllVariables()
         Exit Sub
 ErrHandeler:
-        If DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, , "New Purchase Ticket" & vbCrLf & Err.Number & " - " & Err.Description, MessageBoxType.fusAbortRetryIgnore) = fusMessageBoxResult.fusAbort Then
+        If DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, "", "New Purchase Ticket" & vbCrLf & Err.Number & " - " & Err.Description, MessageBoxType.fusAbortRetryIgnore) = fusMessageBoxResult.fusAbort Then
             ClearAllVariables()
             Exit Sub
         End If
@@ -2257,7 +2257,7 @@ ErrHandeler:
         ClearAllVariables()
         Exit Sub
 ErrHandeler:
-        If DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, , "New Customer Ticket" & vbCrLf & Err.Number & " - " & Err.Description, MessageBoxType.fusAbortRetryIgnore) = fusMessageBoxResult.fusAbort Then
+        If DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, "", "New Customer Ticket" & vbCrLf & Err.Number & " - " & Err.Description, MessageBoxType.fusAbortRetryIgnore) = fusMessageBoxResult.fusAbort Then
             ClearAllVariables()
             Exit Sub
         End If

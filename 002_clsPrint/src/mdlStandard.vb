@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Threading
 Imports C1.Win.C1FlexGrid
 
-Module mdlStandard
+Public Module mdlStandard
 
     Public Const POSExeVersion As Double = 2.0413
     Public Const ProductVersion As String = "1.0.2.0413"
