@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Enumerations the printing code compares against. Option values are stored as character codes,
-''' like OptionResult (Yes = Asc("9"), No = Asc(":")); OPOSMaster.DriverType 212 is the printer
-''' driven by its own configured character codes.
+''' in OptionResult's numbers (Yes = Asc("9"), No = Asc(":")); OPOSMaster.DriverType 212 (DOS) is
+''' the printer driven by its own configured character codes.
 ''' </summary>
 Public Enum WebServicePrintResultType
     Null = 0
@@ -14,13 +14,13 @@ Public Enum PrintDeviceType
 End Enum
 
 Public Enum DeviceType
-    Print = 212
-    Printer = 212
-    CustomerDisplay = 212
+    Print = OptionResult.DOS
+    Printer = OptionResult.DOS
+    CustomerDisplay = OptionResult.DOS
 End Enum
 
 Public Enum PrinterType
-    WINDOWS = 212
+    WINDOWS = OptionResult.DOS
 End Enum
 
 Public Enum YesNo
@@ -29,10 +29,10 @@ Public Enum YesNo
 End Enum
 
 Public Enum DecimalDigit
-    Digit0 = 79
-    Digit1 = 80
-    Digit2 = 81
-    Digit3 = 82
+    Digit0 = OptionResult.Zero
+    Digit1 = OptionResult.One
+    Digit2 = OptionResult.Two
+    Digit3 = OptionResult.Three
 End Enum
 
 Public Enum DateOptions
@@ -41,28 +41,28 @@ Public Enum DateOptions
 End Enum
 
 Public Enum Grouping
-    SubGroup = 85
-    Department = 86
-    Brand = 87
-    ProductGroup = 88
+    SubGroup = OptionResult.SubGroup
+    Department = OptionResult.Department
+    Brand = OptionResult.Brand
+    ProductGroup = OptionResult.Group
 End Enum
 
 Public Enum ItemCode
-    UserDefined = 89
+    UserDefined = OptionResult.UserDefinedCode
 End Enum
 
 Public Enum ModifierDetailsPrintOption
-    ShowAllModifiersOnSingleLine = 90
-    ShowAllModifiersDifferentLines = 91
+    ShowAllModifiersOnSingleLine = OptionResult.[Single]
+    ShowAllModifiersDifferentLines = OptionResult.[Double]
 End Enum
 
 Public Enum FQDetailsPrintOption
-    ShowAllFQsOnSingleLine = 92
-    ShowAllFQsDifferentLines = 93
+    ShowAllFQsOnSingleLine = OptionResult.[Single]
+    ShowAllFQsDifferentLines = OptionResult.[Double]
 End Enum
 
 Public Enum OtherLanguagePrintIndicator
-    ModiferOtherItemPrintName = 94
+    ModiferOtherItemPrintName = 774
 End Enum
 
 Public Enum SalesType
@@ -78,6 +78,6 @@ End Enum
 
 Partial Public Class Printing
     Public Enum PrintHeaderFrom
-        Setup = 122
+        Setup = OptionResult.[Option]
     End Enum
 End Class

@@ -12,7 +12,7 @@ Partial Public Class HtmlPrintUtils
                 If Not Me.defPrinter = Me.printer Then SetDefaultPrinter(Me.printer)
             End If
             Me.clearPageSetup()
-            Dim documentInstance As SHDocVw.WebBrowser = CType(browser.ActiveXInstance, SHDocVw.WebBrowser)
+            Dim documentInstance As SHDocVw.IWebBrowser2 = CType(browser.ActiveXInstance, SHDocVw.IWebBrowser2)
             documentInstance.PutProperty("WebBrowserControl", browser)
             AddHandler documentInstance.PrintTemplateTeardown, AddressOf IE_OnPrintTemplateTeardown
             documentInstance.ExecWB(SHDocVw.OLECMDID.OLECMDID_PRINT, SHDocVw.OLECMDEXECOPT.OLECMDEXECOPT_DONTPROMPTUSER)

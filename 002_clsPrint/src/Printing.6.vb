@@ -132,7 +132,7 @@ Partial Public Class Printing
                     strHeaderCouponField = ConvertToPrinterCode(strHeaderCoupon)
                     strHeaderCoupon = ""
                     sTemp = strHeaderCouponField.Split("*"c)
-                    For Each str In sTemp
+                    For Each str As String In sTemp
                         strHeaderCoupon &= AssignCmd(Command.Normal, False, False) & AssignCmd(Command.Center, True, False) & RTrim(BreakString(str, iCol, 0, "", vbNewLine, "", ""))
                         strHeaderCoupon &= vbNewLine
                     Next
@@ -142,7 +142,7 @@ Partial Public Class Printing
                     strHeaderCouponField = ConvertToPrinterCode(strFooterCoupon)
                     strFooterCoupon = ""
                     sTemp = strHeaderCouponField.Split("*"c)
-                    For Each str In sTemp
+                    For Each str As String In sTemp
                         strFooterCoupon &= AssignCmd(Command.Normal, False, False) & AssignCmd(Command.Center, True, False) & RTrim(BreakString(str, iCol, 0, "", vbNewLine, "", ""))
                         strFooterCoupon &= vbNewLine
                     Next

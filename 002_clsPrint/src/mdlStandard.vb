@@ -1368,6 +1368,19 @@ L0:
         FoodTag_KOTPrinter = 767
         FoodTag_BarcodePrinterDOS = 768
 
+        Impact_OPOS = DOS
+        HomeDeliveryMode = FoodTag_HD
+        HomeDeliveryMode2 = FoodTag_HD_Quick
+        HomeDeliveryMode3 = FoodTag_HD_Table
+        HomeDeliveryMode4 = FoodTag_HD_Table_Quick
+        Mode2 = QuickMode
+        Mode55 = TableMode
+        ThermalPrinter_CRW3600 = FoodTag_BarcodePrinterDOS
+        VirtualPrinter = 769
+        Tag = 770
+        FromKOT2 = 771
+        ItemCodeOther = 772
+        OnModifier = 773
     End Enum
 
 #End Region
@@ -1991,6 +2004,22 @@ L0:
 
         PrintFoodTagOn = 2532
 
+        ' Option values these print options are compared with (OptionResult's numbers).
+        Y_One_N = OptionResult.Yes
+        Y_Zero_N = OptionResult.No
+        None = OptionResult.None
+        UserDefined = OptionResult.[Option]
+        PurchaseCost = OptionResult.PurchaseCost
+        SellingPrice = OptionResult.SalePrice
+        MRP = OptionResult.MRP
+        DecimalPlace2 = OptionResult.Two
+        DecimalPlace3 = OptionResult.Three
+        DecimalPlace4 = 123
+        ProductChildID = OptionResult.ProductChildID
+        UPCEAN = OptionResult.UPCEAN
+        UserDefinedCode = OptionResult.UserDefinedCode
+        SingleLine = OptionResult.[Single]
+        MultiLine = OptionResult.[Double]
     End Enum
 
 
@@ -2212,6 +2241,8 @@ L0:
         RestMenuItem
         RestModifierItem
         ForcedQuestionItem
+        UnitBreakage
+        CourseBreakage
         Production = 73
         Consumption = 235
         Shortage = 236

@@ -30,10 +30,6 @@ Namespace DevExpress.XtraBars
 
     Public Class ItemClickEventArgs
         Inherits EventArgs
-        Public ReadOnly Property Item As BarItem
-        Public Sub New(item As BarItem)
-            Me.Item = item
-        End Sub
     End Class
 
     Public Delegate Sub ItemClickEventHandler(sender As Object, e As ItemClickEventArgs)
@@ -61,10 +57,6 @@ Namespace DevExpress.XtraBars
                 Return Manager.Images
             End Get
         End Property
-
-        Public Sub PerformClick()
-            RaiseEvent ItemClick(Me, New ItemClickEventArgs(Me))
-        End Sub
     End Class
 
     Public Class BarLargeButtonItem

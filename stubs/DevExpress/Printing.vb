@@ -45,28 +45,28 @@ Namespace DevExpress.XtraPrinting.Control
     Public Class PrintControl
         Inherits DataGridView
 
-        Private system As DevExpress.XtraPrinting.PrintingSystem
+        Private printingSys As DevExpress.XtraPrinting.PrintingSystem
 
         Public Sub New()
-            ReadOnly = True
+            Me.ReadOnly = True
             AllowUserToAddRows = False
         End Sub
 
         Public Property PrintingSystem As DevExpress.XtraPrinting.PrintingSystem
             Get
-                Return system
+                Return printingSys
             End Get
             Set(value As DevExpress.XtraPrinting.PrintingSystem)
-                If system IsNot Nothing Then RemoveHandler system.DocumentChanged, AddressOf ShowDocument
-                system = value
-                If system IsNot Nothing Then AddHandler system.DocumentChanged, AddressOf ShowDocument
+                If printingSys IsNot Nothing Then RemoveHandler printingSys.DocumentChanged, AddressOf ShowDocument
+                printingSys = value
+                If printingSys IsNot Nothing Then AddHandler printingSys.DocumentChanged, AddressOf ShowDocument
                 ShowDocument(Me, EventArgs.Empty)
             End Set
         End Property
 
         Private Sub ShowDocument(sender As Object, e As EventArgs)
             DataSource = Nothing
-            If system IsNot Nothing Then DataSource = system.Document
+            If printingSys IsNot Nothing Then DataSource = printingSys.Document
         End Sub
     End Class
 
