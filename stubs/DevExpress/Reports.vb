@@ -11,36 +11,48 @@ Namespace DevExpress.XtraReports.UI
         Public ReadOnly Property DesignerOptions As New DesignerOptions
         ''' <summary>The layout file last loaded; the stand-in lays every report out as plain rows.</summary>
         Public Property LayoutFile As String
+        Private dataMember As String = ""
 
+        ''' <summary>Reads the layout, an XML file whose root may name the DataSource table to print (DataMember).</summary>
         Public Sub LoadLayout(fileName As String)
+            Dim layout As New System.Xml.XmlDocument
+            layout.Load(fileName)
             LayoutFile = fileName
+            dataMember = layout.DocumentElement.GetAttribute("DataMember")
         End Sub
 
-        ''' <summary>Builds the document: the rows of the DataSource, handed to the printing system.</summary>
+        ''' <summary>The rows the report prints: the DataMember table of the DataSource, or its first table.</summary>
+        Friend ReadOnly Property Rows As DataTable
+            Get
+                Return ReportRows.Table(DataSource, dataMember)
+            End Get
+        End Property
+
+        ''' <summary>Builds the document: the report's rows, handed to the printing system.</summary>
         Public Sub CreateDocument(buildPagesInBackground As Boolean)
-            PrintingSystem.SetDocument(ReportRows.Table(DataSource))
+            PrintingSystem.SetDocument(Rows)
         End Sub
 
         Public Sub ExportToCsv(path As String)
-            ReportRows.WriteFile(DataSource, path, ",")
+            ReportRows.WriteFile(Rows, path, ",")
         End Sub
         Public Sub ExportToXls(path As String)
-            ReportRows.WriteFile(DataSource, path, vbTab)
+            ReportRows.WriteFile(Rows, path, vbTab)
         End Sub
         Public Sub ExportToImage(path As String, format As System.Drawing.Imaging.ImageFormat)
-            ReportRows.WriteFile(DataSource, path, vbTab)
+            ReportRows.WriteFile(Rows, path, vbTab)
         End Sub
         Public Sub ExportToMht(path As String)
-            ReportRows.WriteFile(DataSource, path, vbTab)
+            ReportRows.WriteFile(Rows, path, vbTab)
         End Sub
         Public Sub ExportToPdf(path As String)
-            ReportRows.WriteFile(DataSource, path, vbTab)
+            ReportRows.WriteFile(Rows, path, vbTab)
         End Sub
         Public Sub ExportToRtf(path As String)
-            ReportRows.WriteFile(DataSource, path, vbTab)
+            ReportRows.WriteFile(Rows, path, vbTab)
         End Sub
         Public Sub ExportToText(path As String)
-            ReportRows.WriteFile(DataSource, path, vbTab)
+            ReportRows.WriteFile(Rows, path, vbTab)
         End Sub
     End Class
 
@@ -77,16 +89,16 @@ Namespace DevExpress.XtraReports.UI
         End Sub
 
         Public Sub Print()
-            Using doc = ReportRows.Document(report.DataSource, settings)
+            Using doc = ReportRows.Document(report.Rows, settings)
                 If Not PrintingSystem.ShowPrintStatusDialog Then doc.PrintController = New StandardPrintController
-                doc.Print()
+                doc.PrintPages()
             End Using
         End Sub
 
         Public Sub PrintDialog()
-            Using doc = ReportRows.Document(report.DataSource, settings), dlg As New System.Windows.Forms.PrintDialog
+            Using doc = ReportRows.Document(report.Rows, settings), dlg As New System.Windows.Forms.PrintDialog
                 dlg.Document = doc
-                If dlg.ShowDialog() = DialogResult.OK Then doc.Print()
+                If dlg.ShowDialog() = DialogResult.OK Then doc.PrintPages()
             End Using
         End Sub
 
@@ -94,9 +106,10 @@ Namespace DevExpress.XtraReports.UI
         End Sub
     End Class
 
-    ''' <summary>The rows of a report's DataSource (a DataSet's first table, a DataTable or a DataView) as text.</summary>
+    ''' <summary>The rows of a report's DataSource (a DataSet's named or first table, a DataTable or a DataView) as text.</summary>
     Friend Module ReportRows
-        Function Table(source As Object) As DataTable
+        Function Table(source As Object, Optional member As String = "") As DataTable
+            If TypeOf source Is DataSet AndAlso DirectCast(source, DataSet).Tables.Contains(member) Then Return DirectCast(source, DataSet).Tables(member)
             If TypeOf source Is DataSet Then Return If(DirectCast(source, DataSet).Tables.Count > 0, DirectCast(source, DataSet).Tables(0), New DataTable)
             If TypeOf source Is DataView Then Return DirectCast(source, DataView).ToTable()
             Return If(TryCast(source, DataTable), New DataTable)
@@ -125,9 +138,9 @@ Namespace DevExpress.XtraReports.UI
         End Sub
 
         ''' <summary>A PrintDocument that prints the tab-separated lines, as many to a page as fit.</summary>
-        Function Document(source As Object, settings As PrinterSettings) As PrintDocument
+        Function Document(source As Object, settings As PrinterSettings) As RowsDocument
             Dim pending = Lines(source, vbTab)
-            Dim doc As New PrintDocument With {.PrinterSettings = settings}
+            Dim doc As New RowsDocument With {.PrinterSettings = settings}
             AddHandler doc.PrintPage,
                 Sub(sender, e)
                     Using font As New Font(FontFamily.GenericMonospace, 9)
@@ -143,6 +156,29 @@ Namespace DevExpress.XtraReports.UI
             Return doc
         End Function
     End Module
+
+    ''' <summary>
+    ''' A PrintDocument that prints to the printer, or, with no printer installed (Mono's printing then
+    ''' refuses to start), draws its pages on a page-sized bitmap as a print preview would.
+    ''' </summary>
+    Friend Class RowsDocument
+        Inherits PrintDocument
+
+        Sub PrintPages()
+            If PrinterSettings.IsValid Then
+                Print()
+                Return
+            End If
+            Using page As New Bitmap(850, 1100), g = Graphics.FromImage(page)
+                Dim e As PrintPageEventArgs
+                Do
+                    g.Clear(Color.White)
+                    e = New PrintPageEventArgs(g, New Rectangle(100, 100, 650, 900), New Rectangle(0, 0, 850, 1100), DefaultPageSettings)
+                    OnPrintPage(e)
+                Loop While e.HasMorePages AndAlso Not e.Cancel
+            End Using
+        End Sub
+    End Class
 
 End Namespace
 
