@@ -52,39 +52,42 @@ Public Class Service
                                        IncomingVersion As String, IncomingHash As String, RemoteInsert As Boolean, CheckForDuplication As Boolean, bSeedData As Boolean, CompressData As Byte(), bCompress As Boolean, iPriority As Integer, strConnectionString As String) As Boolean Implements IService1.InsertUpdateDelete
         output1 = 0
         Message = ""
-        Using cn As New SqlConnection(ConnectionString)
-            cn.Open()
-            Dim tr = cn.BeginTransaction()
-            Try
-                For Each e In xElement.Elements()
-                    Dim table = e.Attribute("Table")?.Value
-                    Dim where = e.Elements().FirstOrDefault(Function(c) c.Name.LocalName.ToLower() = "where")?.Value
-                    Dim columns = e.Elements().Where(Function(c) c.Name.LocalName.ToLower() <> "where").Select(Function(c) c.Name.LocalName).ToList()
-                    Dim sql As String
-                    Select Case e.Name.LocalName.ToLower()
-                        Case "insert" : sql = "insert into " & table & "(" & String.Join(",", columns) & ") values (" & String.Join(",", columns.Select(Function(c) "@" & c)) & ")"
-                        Case "update" : sql = "UPDATE " & table & " set " & String.Join(",", columns.Select(Function(c) c & "=@" & c)) & " where " & where
-                        Case "delete" : sql = "delete from " & table & " WHERE " & where
-                        Case "sql" : sql = e.Value
-                        Case Else : Continue For
-                    End Select
-                    Using cmd As New SqlCommand(sql, cn, tr) With {.CommandTimeout = iTimeOut}
-                        If e.Name.LocalName <> "sql" Then
-                            For Each c In e.Elements().Where(Function(x) x.Name.LocalName.ToLower() <> "where")
+        Try
+            Using cn As New SqlConnection(ConnectionString)
+                cn.Open()
+                Dim tr = cn.BeginTransaction()
+                Try
+                    For Each e In xElement.Elements()
+                        Dim table = e.Attribute("Table")?.Value
+                        Dim where = e.Elements().FirstOrDefault(Function(c) c.Name.LocalName.ToLower() = "where")?.Value
+                        Dim columns = e.Elements().Where(Function(c) c.Name.LocalName.ToLower() <> "where").ToList()
+                        Dim names = columns.Select(Function(c) c.Name.LocalName)
+                        Dim sql As String
+                        Select Case e.Name.LocalName.ToLower()
+                            Case "insert" : sql = "insert into " & table & "(" & String.Join(",", names) & ") values (" & String.Join(",", names.Select(Function(c) "@" & c)) & ")"
+                            Case "update" : sql = "UPDATE " & table & " set " & String.Join(",", names.Select(Function(c) c & "=@" & c)) & " where " & where
+                            Case "delete" : sql = "delete from " & table & " WHERE " & where
+                            Case "sql" : sql = e.Value
+                            Case Else : Continue For
+                        End Select
+                        Using cmd As New SqlCommand(sql, cn, tr) With {.CommandTimeout = iTimeOut}
+                            For Each c In columns
                                 cmd.Parameters.AddWithValue("@" & c.Name.LocalName, c.Value)
                             Next
-                        End If
-                        cmd.ExecuteNonQuery()
-                    End Using
-                Next
-                tr.Commit()
+                            cmd.ExecuteNonQuery()
+                        End Using
+                    Next
+                    tr.Commit()
+                Catch
+                    tr.Rollback()
+                    Throw
+                End Try
                 Return True
-            Catch ex As Exception
-                tr.Rollback()
-                Message = ex.Message
-                Return False
-            End Try
-        End Using
+            End Using
+        Catch ex As Exception
+            Message = ex.Message
+            Return False
+        End Try
     End Function
 
 End Class

@@ -106,6 +106,11 @@ Public Module Dialect
         Return Char.IsLetterOrDigit(c) OrElse c = "_"c
     End Function
 
+    ''' <summary>Token i, or an empty one past the end.</summary>
+    Public Function At(t As List(Of Tok), i As Integer) As Tok
+        Return If(i < t.Count, t(i), New Tok(TK.Sym, "", 0))
+    End Function
+
     ''' <summary>Index of the ")" matching the "(" at i.</summary>
     Public Function Close(t As List(Of Tok), i As Integer) As Integer
         Dim d = 0
@@ -221,10 +226,10 @@ Public Module Dialect
     End Function
 
     ''' <summary>Every name spelling in the batch, lower-cased name to spelling; aliases win.</summary>
-    Public Sub Spellings(t As List(Of Tok), map As Dictionary(Of String, String))
+    Public Sub Spellings(t As List(Of Tok), map As Dictionary(Of String, String), Optional calls As Boolean = False)
         For j = 0 To t.Count - 1
             Dim k = t(j)
-            If k.Kind = TK.Quoted OrElse k.Kind = TK.Temp OrElse (k.Kind = TK.Word AndAlso Not (j + 1 < t.Count AndAlso t(j + 1).Sym("("))) Then
+            If k.Kind = TK.Quoted OrElse k.Kind = TK.Temp OrElse (k.Kind = TK.Word AndAlso (calls OrElse Not At(t, j + 1).Sym("("))) Then
                 Dim key = k.Text.ToLowerInvariant()
                 If j > 0 AndAlso t(j - 1).Up = "AS" Then map(key) = k.Text Else If Not map.ContainsKey(key) Then map(key) = k.Text
             ElseIf k.Kind = TK.Str AndAlso j > 0 AndAlso t(j - 1).Up = "AS" Then

@@ -66,6 +66,7 @@ End Class
 Public Class TdsReader
     Public ReadOnly B As Byte()
     Public Pos As Integer
+    Public LastCol As Col
     Public Sub New(data As Byte())
         B = data
     End Sub
@@ -111,9 +112,19 @@ Public Class TdsReader
         Return ms.ToArray()
     End Function
 
-    ''' <summary>A parameter's TYPE_INFO and value, as a .NET value (DBNull for NULL).</summary>
+    ''' <summary>A parameter's TYPE_INFO and value, as a .NET value (DBNull for NULL); LastCol gets its type.</summary>
     Public Function Value() As Object
         Dim t = U8()
+        LastCol = New Col With {.Kind = ColKind.NVarChar, .Size = If(t = &HE7 OrElse t = &HEF OrElse t = &HA7 OrElse t = &HAF, B(Pos) + B(Pos + 1) * 256, -1)}
+        Select Case t
+            Case &H30, &H34, &H38, &H7F, &H26 : LastCol.Kind = ColKind.Int : LastCol.Size = If(t = &H26, B(Pos), If(t = &H30, 1, If(t = &H34, 2, If(t = &H38, 4, 8))))
+            Case &H32, &H68 : LastCol.Kind = ColKind.Bit
+            Case &H3B, &H3E, &H6D : LastCol.Kind = ColKind.Float : LastCol.Size = If(t = &H6D, B(Pos), If(t = &H3B, 4, 8))
+            Case &H3D, &H6F, &H28, &H2A, &H2B : LastCol.Kind = ColKind.DateTime
+            Case &H6A, &H6C, &H6E : LastCol.Kind = ColKind.Dec : LastCol.Size = If(t = &H6E, 4, B(Pos + 2))
+            Case &HA5, &HAD, &H22 : LastCol.Kind = ColKind.VarBinary : LastCol.Size = If(t = &H22 OrElse B(Pos) + B(Pos + 1) * 256 = &HFFFF, -1, 0)
+        End Select
+        If LastCol.Kind = ColKind.NVarChar Then LastCol.Size = If(LastCol.Size = &HFFFF, -1, 0)
         Select Case t
             Case &H30 : Return CByte(U8())
             Case &H34 : Return CShort(U16())
@@ -250,7 +261,16 @@ Public Class TdsWriter
     Public Sub ColMetadata(cols As List(Of Col))
         U8(&H81) : U16(cols.Count)
         For Each c In cols
-            w.Write(0) : U16(1)
+            w.Write(0) : U16(1) : TypeInfo(c)
+            BStr(If(c.Name.Length > 128, c.Name.Substring(0, 128), c.Name))
+        Next
+    End Sub
+
+    Public Sub ReturnValue(ordinal As Integer, name As String, c As Col, v As Object)
+        U8(&HAC) : U16(ordinal) : BStr(name) : U8(1) : w.Write(0) : U16(0) : TypeInfo(c) : Value(c, v)
+    End Sub
+
+    Private Sub TypeInfo(c As Col)
             Select Case c.Kind
                 Case ColKind.Int : U8(&H26) : U8(c.Size)
                 Case ColKind.Bit : U8(&H68) : U8(1)
@@ -260,8 +280,6 @@ Public Class TdsWriter
                 Case ColKind.NVarChar : U8(&HE7) : U16(If(c.Size < 0, &HFFFF, 8000)) : w.Write(New Byte() {9, 4, &HD0, 0, &H34})
                 Case ColKind.VarBinary : U8(&HA5) : U16(If(c.Size < 0, &HFFFF, 8000))
             End Select
-            BStr(If(c.Name.Length > 128, c.Name.Substring(0, 128), c.Name))
-        Next
     End Sub
 
     Public Sub Row(cols As List(Of Col), vals As Object())

@@ -1,11 +1,12 @@
 -- Kitchen order ticket data for one sale (Printing.PrintKOT, read by PrintKOTItems and PrintFoodTag).
 -- Called as EXEC SP_KOTPrinting GroupingOn, PrintOnGrouping, IsRePrint, SerialNumber, PrintYMD, 0, KOTNumber,
--- where KOTNumber is '' for every KOT of the sale.
+-- where KOTNumber is '' (converted to 0, as T-SQL converts '' to float) for every KOT of the sale.
 -- Result 1: one row per line to print, with the kitchen printer it goes to (after redirection), that
 --   printer's settings and commands, and the bill, table and customer details. Rows come sorted by
---   KOTNumber, Group and CancellationReasonID, each main item (ProductID = ModifierProductID) before its
---   modifiers. Group is the grouping value chosen by GroupingOn (78 department, 79 group, 80 sub group,
---   81 brand, 262 counter; anything else puts every line in one group).
+--   KOTNumber, Group and CancellationReasonID, then an item's lines (same ModifierProductID) together in
+--   SrlNo order. Group is the grouping value chosen by GroupingOn (78 department, 79 group, 80 sub group,
+--   81 brand, 262 counter; anything else puts every line in one group). PrintOnGrouping and the sixth
+--   argument only matter to the caller.
 -- Result 2: the KOT numbers whose lines are not yet printed; the caller then sets their IsPrinted.
 -- Result 3: one row whose first cell is a heading for a table that already had KOTs printed, or ''.
 CREATE PROCEDURE SP_KOTPrinting
@@ -15,7 +16,7 @@ CREATE PROCEDURE SP_KOTPrinting
     @SerialNumber numeric(18,4),
     @PrintYMD int,
     @Reserved int,
-    @KOTNumber nvarchar(50)
+    @KOTNumber float
 AS
 BEGIN
     SELECT D.SerialNumber, D.SrlNo, D.KOTNumber,
@@ -100,13 +101,13 @@ BEGIN
         LEFT JOIN CounterMaster AS CM1 ON CM1.CounterID = RC1.CounterID
     WHERE H.SerialNumber = @SerialNumber
         AND (@IsRePrint = 1 OR D.IsPrinted = 0)
-        AND D.KOTNumber = (CASE WHEN @KOTNumber = '' THEN D.KOTNumber ELSE CONVERT(numeric(18,4), @KOTNumber) END)
+        AND (CONVERT(float, @KOTNumber) = 0 OR D.KOTNumber = CONVERT(float, @KOTNumber))
     ORDER BY D.KOTNumber, [Group], D.CancellationReasonID, D.ModifierProductID, D.SrlNo;
 
     SELECT DISTINCT D.KOTNumber
     FROM SaleDetail AS D
     WHERE D.SerialNumber = @SerialNumber AND D.IsPrinted = 0
-        AND D.KOTNumber = (CASE WHEN @KOTNumber = '' THEN D.KOTNumber ELSE CONVERT(numeric(18,4), @KOTNumber) END);
+        AND (CONVERT(float, @KOTNumber) = 0 OR D.KOTNumber = CONVERT(float, @KOTNumber));
 
     SELECT (CASE WHEN COUNT(*) > 0 THEN 'Running Table' ELSE '' END) AS RunningTable
     FROM SaleDetail AS D
@@ -119,7 +120,8 @@ GO
 -- DigitPercent, DigitTax, SerialNumber, DateFormat, TimeFormat, ServerLocation, SessionID.
 -- Result sets in the order ShowPreview binds them: 0 Header (one row per bill line, with SerialNumber,
 -- ProductID and CustomerID for the relations), 1 TaxSummary, 2 TaxDetail, 3 ChargesDetail, 4 GiftVoucher,
--- 5 Payment, 6 ProductUDF, 7 CustomerUDF; the last one becomes "Session Detail".
+-- 5 Payment, 6 ProductUDF, 7 CustomerUDF, then one row that ShowPreview names "Session Detail". Gift vouchers
+-- are the payments made with a prepaid card (CardSerial <> 0).
 CREATE PROCEDURE sp_TouchPOSBillPrint
     @Header nvarchar(max),
     @HeaderImagePath nvarchar(500),
@@ -175,9 +177,10 @@ BEGIN
     WHERE CD.SerialNumber = @SerialNumber
     ORDER BY CD.ChargesSerialNumber;
 
-    SELECT H.SerialNumber, H.DiscountCouponID
-    FROM SaleHeader AS H
-    WHERE H.SerialNumber = @SerialNumber AND H.DiscountCouponID <> 0;
+    SELECT P.SerialNumber, P.CardSerial, M.MOPName, P.Amount
+    FROM SalePayment AS P
+        INNER JOIN ModeOfPayment AS M ON M.MOPID = P.MOPID
+    WHERE P.SerialNumber = @SerialNumber AND P.CardSerial <> 0;
 
     SELECT P.SerialNumber, M.MOPName, P.Amount, P.TenderAmount, P.ReturnAmount, P.IsTIP
     FROM SalePayment AS P
@@ -193,7 +196,7 @@ BEGIN
     FROM CustomerDetail AS Cu
     WHERE Cu.CustomerID IN (SELECT H.CustomerID FROM SaleHeader AS H WHERE H.SerialNumber = @SerialNumber);
 
-    SELECT @SessionID AS SessionID, @ServerLocation AS ServerLocation, @DateFormat AS DateFormat, @TimeFormat AS TimeFormat,
+    SELECT @SessionID AS SessionID, @ServerLocation AS ServerLocation, @DateFormat AS DateDisplayFormat, @TimeFormat AS TimeDisplayFormat,
         @DigitAmount AS DigitAfterDecimalRateANDAmount, @DigitQty AS DigitAfterDecimalQty,
         @DigitPercent AS DigitAfterDecimalPercent, @DigitTax AS DigitAfterDecimalTax;
 END

@@ -1,0 +1,76 @@
+''' <summary>Report preview, print, e-mail export and designer through Printing.ShowPreview, on a two-line bill.</summary>
+Public Class PreviewTests
+    Private Const Bill As String = "9001.0001"
+    Private ReadOnly conString As String = ConfigurationManager.AppSettings("ConnectionString")
+    Private ReadOnly printer As New Printing
+
+    Public Sub New()
+        Printing.ServerLocation = AppDomain.CurrentDomain.BaseDirectory
+        clsDataAccess.ExecuteNonQuery(conString,
+            "DELETE FROM SaleHeader WHERE SerialNumber = " & Bill & "; DELETE FROM SaleDetail WHERE SerialNumber = " & Bill & "; " &
+            "DELETE FROM ProductMaster WHERE ProductID IN ('PV1', 'PV2'); " &
+            "INSERT INTO SaleHeader (SerialNumber, VoucherID, VchNumber, LocationID, UserID, CustomerID, BillAmount, IsPrinted) VALUES (" & Bill & ", 1, 9001, 1, 1, '', 170, 0); " &
+            "INSERT INTO SaleDetail (SerialNumber, SrlNo, ProductID, ProductChildID, Quantity, SaleRate, FinalSaleAmount, CancellationReasonID) VALUES " &
+            "(" & Bill & ", 1, 'PV1', 'PV1-01', 2, 60, 120, 0), (" & Bill & ", 2, 'PV2', 'PV2-01', 1, 50, 50, 0); " &
+            "INSERT INTO ProductMaster (ProductID, ProductName, PrintName) VALUES ('PV1', 'Masala Tea', 'Masala Tea'), ('PV2', 'Veg Sandwich', 'Veg Sandwich')")
+    End Sub
+
+    ''' <summary>Runs ShowPreview for the report while a timer closes every window it opens; returns those windows.</summary>
+    Private Function Preview(report As Integer, Optional attachment As EmailAttachmentType = EmailAttachmentType.None, Optional fastPrint As Boolean = False,
+                             Optional design As String = "") As List(Of Form)
+        Dim opened As New List(Of Form)
+        Using closer As New Timer With {.Interval = 300}
+            AddHandler closer.Tick, Sub()
+                                        For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible).ToList()
+                                            opened.Add(f)
+                                            f.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            printer.ShowPreview(report & "~" & Bill & "~POSInvoice.repx~" & design, conString, "POS1", "dd/MM/yyyy", "HH:mm", "", "", 2, 3, 2, 2, "", "", "", 1, "1",
+                                False, attachment, fastPrint)
+        End Using
+        Return opened
+    End Function
+
+    Private Function Lines(table As DataTable) As String
+        Return String.Join(vbLf, table.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)))
+    End Function
+
+    <Fact>
+    Public Sub PreviewWindowShowsTheBillLinesOfTheKotReceipt()
+        Dim window = Preview(37).OfType(Of frmPrint).Single()
+        Dim shown = Lines(window.Controls.OfType(Of DevExpress.XtraPrinting.Control.PrintControl).Single().PrintingSystem.Document)
+        Assert.Contains("Masala Tea", shown)
+        Assert.Contains("Veg Sandwich", shown)
+        Assert.False(window.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub CsvAttachmentHoldsTheLinesAndLeavesThePrintCount()
+        Dim tempList = Path.Combine(New ApplicationServices.ApplicationBase().Info.DirectoryPath, "TempList")
+        Directory.CreateDirectory(tempList)
+        Assert.Empty(Preview(10, EmailAttachmentType.CSV))
+        Dim csv = File.ReadAllLines(Printing.AttachmentFilePath)
+        Assert.Contains(csv, Function(l) l.Contains("Masala Tea") AndAlso l.Contains("2.000") AndAlso l.Contains("120.000") AndAlso l.Contains("PV1-01"))
+        Assert.Contains(csv, Function(l) l.Contains("Veg Sandwich") AndAlso l.Contains("50.000"))
+        Assert.Equal(0, IsPrinted())
+    End Sub
+
+    <Fact>
+    Public Sub FastPrintCountsThePrint()
+        Assert.Empty(Preview(10, fastPrint:=True))
+        Assert.Equal(1, IsPrinted())
+    End Sub
+
+    <Fact>
+    Public Sub DesignerOpensWithTheReportAndItsLayout()
+        Dim designer = Preview(10, design:="Design").OfType(Of DevExpress.XtraReports.UserDesigner.XRDesignFormEx).Single()
+        Assert.EndsWith("POSInvoice.repx", designer.DesignPanel.FileName)
+        Assert.Contains("Veg Sandwich", Lines(CType(designer.Report.DataSource, DataSet).Tables(0)))
+    End Sub
+
+    Private Function IsPrinted() As Integer
+        Return CInt(clsDataAccess.ExecuteDataSet(conString, "SELECT IsPrinted FROM SaleHeader WHERE SerialNumber = " & Bill).Tables(0).Rows(0)(0))
+    End Function
+End Class
