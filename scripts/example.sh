@@ -10,5 +10,10 @@ run() { # project folder, program name
 }
 case "${1:-}" in
   appxml) run AppXmlExample AppXmlExample ;;
-  *) echo "usage: bash scripts/example.sh appxml" >&2; exit 2 ;;
+  xmlutility) # needs the database: services started, sample rows loaded
+    trap 'bash scripts/services.sh stop' EXIT
+    bash scripts/services.sh start
+    mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe --load examples/XMLUtilityExample/SampleRows.sql
+    run XMLUtilityExample XMLUtilityExample ;;
+  *) echo "usage: bash scripts/example.sh appxml|xmlutility" >&2; exit 2 ;;
 esac

@@ -199,7 +199,7 @@ Partial Public Class Printing
 
             ' The search below leaves iBegin at the first credit row, or at Rows.Count when there
             ' is none. The reference walk that follows starts from that row, not from row 0.
-            If iVoucherTypeID = 6 Then
+            If iVoucherTypeID = 5 Then
                 For iBegin = 0 To dsVoucher.Tables(0).Rows.Count - 1
                     If Val(dsVoucher.Tables(0).Rows(iBegin)("CrAmt")) <> 0 Then
                         strDesc = strDesc & "Recd with thanks from: " & dsVoucher.Tables(0).Rows(iBegin)("Account").ToString & vbCrLf

@@ -168,7 +168,7 @@ Partial Public Class Printing
                             "FROM " &
                             "((SaleReturnHeader AS H INNER JOIN (SELECT SH.UserID, SUM(SH.BillAmount) AS BillAmount, SUM(D.DiscountFinal) As DiscountFinal, 0 AS OtherDiscount, SUM(SH.RoundOffAmt) AS ROAmt, 0 AS OtherCharges FROM SaleReturnHeader AS SH INNER JOIN (SELECT SerialNumber, SUM(DiscountFinal) AS DiscountFinal FROM SaleReturnDetail GROUP BY SerialNumber) AS D ON SH.SerialNumber = D.SerialNumber WHERE " & strToday & strLocationID & " GROUP BY UserID) AS Temp ON Temp.UserID = H.UserID) LEFT JOIN UserMaster AS U ON U.UserID = H.UserID) INNER JOIN (SaleReturnPayment AS P INNER JOIN ModeOfPayment AS M ON M.MOPID = P.MOPID) ON H.SerialNumber = P.SerialNumber " &
                             "WHERE " & strTodayForBillingForPayments & strBillPaymentLocationID &
-                            "GROUP BY U.UserName, U.[UserID], M.MOPName " &
+                            " GROUP BY U.UserName, U.[UserID], M.MOPName " &
                             "UNION ALL " &
                             "SELECT 'Sale Order' AS TransactionType, U.UserName, U.UserID, MAX(Temp.BillAmount) AS BillAmount, 0 AS TIPAmount, MAX(Temp.DiscountFinal) AS DiscountFinal, MAX(Temp.OtherDiscount) AS OtherDiscount, MAX(Temp.ROAmt) AS ROAmt, MAX(Temp.OtherCharges) AS OtherCharges, M.MOPName, SUM(P.Amount - P.ReturnAmount) AS MOPAmount " &
                             "FROM " &

@@ -134,7 +134,7 @@ Partial Public Class Printing
                dsDeno = clsDataAccess.ExecuteDataSet(strconstring, CStr(ds.Tables(0).Rows(0).Item("DenominationOP")), 600, False, False)
             Else : dsDeno = clsDataAccess.ExecuteDataSet(strconstring, CStr(ds.Tables(0).Rows(0).Item("DenominationCL")), 600, False, False)
             End If
-            If dsDeno.Tables(0).Rows.Count - 1 <> 0 Then
+            If dsDeno.Tables(0).Rows.Count <> 0 Then
                strHeader = strHeader & PadCharacter("Cash Details : ", iGroupCol, " ", FillDirection.FillAtRight, FillDirection.FillAtRight)
                strHeader = strHeader & PadCharacter("", iColQty, " ", FillDirection.FillAtLeft, FillDirection.FillAtRight)
                strHeader = strHeader & PadCharacter("", iColRate, " ", FillDirection.FillAtLeft, FillDirection.FillAtRight)

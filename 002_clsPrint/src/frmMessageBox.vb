@@ -39,6 +39,7 @@ Public Class frmMessageBox
     Public Sub New()
         InitializeComponent()
         AddHandler Me.Resize, AddressOf frmMessageBox_Resize
+        frmMessageBox_Resize(Me, EventArgs.Empty)
     End Sub
 
 #Region "Form Events"
@@ -51,7 +52,7 @@ Public Class frmMessageBox
     ''' Keeps the outline and the title area that Paint draws in step with the form's size.
     ''' </summary>
     Private Sub frmMessageBox_Resize(sender As Object, e As System.EventArgs)
-        clientRect = New Rectangle(0, 0, ClientSize.Width - borderWidth, ClientSize.Height - borderWidth)
+        clientRect = New Rectangle(0, 0, ClientSize.Width, ClientSize.Height)
         titleRect = New Rectangle(borderWidth + 4, borderWidth + 4, ClientSize.Width - 2 * (borderWidth + 4), Font.Height + 4)
         Invalidate()
     End Sub

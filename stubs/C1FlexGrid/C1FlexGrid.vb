@@ -114,11 +114,24 @@ Namespace C1.Win.C1FlexGrid
             Rows.Fixed = Math.Min(Rows.Fixed, Rows.Count)
         End Sub
 
-        ''' <summary>Prints the visible cells, row by row; cells of a merging row that hold the same value print as one.</summary>
+        ''' <summary>The cells of the last print, a line per printed row with a tab between cells, so a run can be read.</summary>
+        Public ReadOnly Property PrintedText As String
+            Get
+                Return printed.ToString()
+            End Get
+        End Property
+        Private ReadOnly printed As New System.Text.StringBuilder
+
+        ''' <summary>Prints the visible cells, row by row; cells of a merging row that hold the same value print as one,
+        ''' and in a merging column a value equal to the one above prints blank.</summary>
         Public Sub PrintGrid(docName As String, flags As PrintGridFlags, header As String, footer As String)
             Dim nextRow = 0
-            Using doc As New PrintDocument With {.DocumentName = docName}
-                AddHandler doc.BeginPrint, Sub(s, e) nextRow = 0
+            Using doc As New GridDocument With {.DocumentName = docName}
+                AddHandler doc.BeginPrint,
+                    Sub(s, e)
+                        nextRow = 0
+                        printed.Clear()
+                    End Sub
                 AddHandler doc.PrintPage,
                     Sub(s, e)
                         Dim lineHeight = Font.GetHeight(e.Graphics) + 4
@@ -132,9 +145,7 @@ Namespace C1.Win.C1FlexGrid
                         e.HasMorePages = nextRow < Rows.Count
                     End Sub
                 If (flags And PrintGridFlags.ShowPreviewDialog) <> 0 Then
-                    Using preview As New PrintPreviewDialog With {.Document = doc}
-                        preview.ShowDialog()
-                    End Using
+                    doc.ShowPreview()
                 ElseIf (flags And PrintGridFlags.ShowPrintDialog) <> 0 Then
                     Using dialog As New PrintDialog With {.Document = doc}
                         If dialog.ShowDialog() = DialogResult.OK Then doc.Print()
@@ -147,6 +158,7 @@ Namespace C1.Win.C1FlexGrid
 
         Private Sub PrintRow(g As Graphics, r As Integer, x As Single, y As Single, height As Single)
             Dim c = 0
+            Dim cells As New List(Of String)
             While c < Cols.Count
                 If Not Cols(c).Visible Then c += 1 : Continue While
                 Dim last = c
@@ -157,16 +169,46 @@ Namespace C1.Win.C1FlexGrid
                 End While
                 Dim style As CellStyle = Nothing
                 If Not Rows(r).CellStyles.TryGetValue(c, style) Then style = If(r < Rows.Fixed, Styles.Fixed, Styles.Normal)
+                Dim text = Convert.ToString(Me(r, c))
+                If AllowMerging <> AllowMergingEnum.None AndAlso Cols(c).AllowMerging AndAlso r > Rows.Fixed AndAlso Object.Equals(Me(r - 1, c), Me(r, c)) Then text = ""
+                cells.Add(text)
                 Dim bounds As New RectangleF(x, y, width, height)
                 Using format As New StringFormat With {.LineAlignment = StringAlignment.Center}
                     format.Alignment = If(style.TextAlign = TextAlignEnum.CenterCenter, StringAlignment.Center, If(style.TextAlign = TextAlignEnum.RightCenter, StringAlignment.Far, StringAlignment.Near))
-                    g.DrawString(Convert.ToString(Me(r, c)), Font, Brushes.Black, bounds, format)
+                    g.DrawString(text, Font, Brushes.Black, bounds, format)
                 End Using
                 If Styles.Normal.Border.Style <> BorderStyleEnum.None Then g.DrawRectangle(Pens.Gray, x, y, width, height)
                 x += width
                 c = last + 1
             End While
+            printed.AppendLine(String.Join(vbTab, cells))
         End Sub
+
+        ''' <summary>A print document whose preview draws its pages on page-sized images itself and shows them,
+        ''' so a preview needs no printer (Mono's own preview asks the printer for its paper).</summary>
+        Private Class GridDocument
+            Inherits PrintDocument
+
+            Public Sub ShowPreview()
+                Dim pages As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .AutoScroll = True, .FlowDirection = FlowDirection.TopDown, .WrapContents = False}
+                Dim e As PrintPageEventArgs
+                OnBeginPrint(New PrintEventArgs)
+                Do
+                    Dim page As New Bitmap(850, 1100)
+                    Using g = Graphics.FromImage(page)
+                        g.Clear(Color.White)
+                        e = New PrintPageEventArgs(g, New Rectangle(100, 100, 650, 900), New Rectangle(0, 0, 850, 1100), Nothing)
+                        OnPrintPage(e)
+                    End Using
+                    pages.Controls.Add(New PictureBox With {.Image = page, .SizeMode = PictureBoxSizeMode.AutoSize})
+                Loop While e.HasMorePages
+                OnEndPrint(New PrintEventArgs)
+                Using preview As New Form With {.Text = "Print preview", .Size = New Size(900, 700)}
+                    preview.Controls.Add(pages)
+                    preview.ShowDialog()
+                End Using
+            End Sub
+        End Class
     End Class
 
     Public Class Row

@@ -20,7 +20,7 @@ Public Class Session
     End Class
 
     Private Shared ReadOnly Ready As New HashSet(Of String)
-    Private Shared ReadOnly AllNames As New Dictionary(Of String, Dictionary(Of String, String))
+    Private Shared ReadOnly AllNames As New Dictionary(Of String, Concurrent.ConcurrentDictionary(Of String, String))
     Private Shared ReadOnly Unnamed As New HashSet(Of String)(("?column? case coalesce count sum max min avg int2 int4 int8 numeric text varchar bpchar timestamp " &
         "float4 float8 date rpad left right datepart datename dateadd datediff tds_identity tds_str tds_datetime tds_num isnull_blank round trunc len " &
         "replace substring charindex upper lower ltrim rtrim getdate octet_length replicate space abs floor ceiling isnumeric tbit tinyint xml " &
@@ -32,7 +32,7 @@ Public Class Session
     Private tx As NpgsqlTransaction
     Private txId As Long
     Private ReadOnly savepoints As New HashSet(Of String)
-    Private names As Dictionary(Of String, String)
+    Private names As Concurrent.ConcurrentDictionary(Of String, String)
     Private out As TdsWriter
     Private lastCount As Long
     Private ReadOnly smallCache As New Dictionary(Of String, String)
@@ -51,6 +51,7 @@ Public Class Session
                 out = New TdsWriter
                 Dim r As New TdsReader(data), closeAfter = False
                 Select Case type
+                    ' PRELOGIN: version 11.0, ENCRYPTION = 2 (not supported), no instance, no MARS
                     Case &H12 : tds.Send(4, New Byte() {0, 0, 26, 0, 6, 1, 0, 32, 0, 1, 2, 0, 33, 0, 1, 3, 0, 34, 0, 0, 4, 0, 34, 0, 1, &HFF, 11, 0, 0, 0, 0, 0, 2, 0, 0}) : Continue Do
                     Case &H10 : closeAfter = Not Login(data)
                     Case &H1
@@ -89,7 +90,7 @@ Public Class Session
                         c.ExecuteNonQuery()
                     End Using
                     pg.ReloadTypes()
-                    Dim map As New Dictionary(Of String, String)
+                    Dim map As New Concurrent.ConcurrentDictionary(Of String, String)
                     Using c As New NpgsqlCommand("SELECT lname, name FROM tds_names", pg), rd = c.ExecuteReader()
                         While rd.Read() : map(rd.GetString(0)) = rd.GetString(1) : End While
                     End Using

@@ -9,8 +9,10 @@ Public Class DataServiceTests
 
     <Fact>
     Public Sub ExecuteNonQuerySendsTheCompressedSqlToTheService()
+        Printing.DirectServicePath = ""
+        clsDataAccess.ExecuteNonQuery(ConString, "DELETE FROM UnitMaster WHERE UnitID = 901; INSERT INTO UnitMaster (UnitID, UnitName) VALUES (901, N'Box')")
         Printing.DirectServicePath = Service
-        Assert.Equal(1, clsDataAccess.ExecuteNonQuery(ConString, "DELETE FROM UnitMaster WHERE UnitID = 901; INSERT INTO UnitMaster (UnitID, UnitName) VALUES (901, N'Crème box')"))
+        Assert.Equal(1, clsDataAccess.ExecuteNonQuery(ConString, "UPDATE UnitMaster SET UnitName = N'Crème box' WHERE UnitID = 901"))
         Printing.DirectServicePath = ""
         Assert.Equal("Crème box", Units("UnitID = 901").Rows(0)("UnitName"))
     End Sub
