@@ -15,7 +15,7 @@ Public Class MessageBoxTests
                       Next
                       page = New Bitmap(f.ClientSize.Width, f.ClientSize.Height)
                       f.DrawToBitmap(page, f.ClientRectangle)
-                      SendKeys.Send("r")
+                      CType(f.Controls("cmdButton1"), Button).PerformClick()
                   End Sub)
         ' Called as the data access code calls it when the server stays busy, its texts from the library's resources.
         Dim texts As New Resources.ResourceManager("clsPrint.clsPrint", GetType(Printing).Assembly)

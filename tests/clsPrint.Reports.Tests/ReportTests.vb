@@ -18,8 +18,10 @@ Public Class ReportTests
             " DELETE FROM CashDrawerBalancing WHERE BatchID = 'B931'; DELETE FROM SaleHeader WHERE LocationID = 931; DELETE FROM SaleDetail WHERE SerialNumber BETWEEN 9311 AND 9314;" &
             " DELETE FROM SalePayment WHERE SerialNumber BETWEEN 9311 AND 9314; DELETE FROM SaleReturnHeader WHERE LocationID = 931;" &
             " DELETE FROM SaleReturnDetail WHERE SerialNumber = 9314.0931; DELETE FROM SaleReturnPayment WHERE SerialNumber = 9314.0931;" &
-            " INSERT INTO OPOSMaster VALUES (931, 'RptPrinter', 1, 0, 0, 40, 0, 1, 0, 0, 0, 0, 0, '', '', 0, 1, '', 0, 0, 0, '', '', '', '', '', '', '', '', '', '', '', '', '');" &
-            " INSERT INTO StationMaster VALUES (931, 'RPT1', 931, 0, 0, 0); INSERT INTO StreetMaster VALUES (931, 'Mill Road'); INSERT INTO LocalityMaster VALUES (931, 'Riverside');" &
+            " INSERT INTO OPOSMaster (OPOSID, OPOSName, DriverType, DevicePort, PNoOfCols, NoOfColsCondense, NumberOfCopy, PNoOfLinesBeforePrint, PNoOfLinesAfterPrint, PCutPaperAfterPrint," &
+            "  OpenDrawer, PrintLogo, LDDisplayMode, LDBlinkRate, LDNoOfLine, LDNoOfCharacter, HTMLCSSStyle, StandardNormal, StandardBold, CondenseNormal, CondenseBold, DblWidthBold," &
+            "  CenterAlign, LeftAlign, CutCommand, BuzzerCommand, CashDrawerCommand, BarcodeCommand) VALUES (931, 'RptPrinter', 0, 0, 40, 0, 1, 0, 0, 0, 0, 0, '', 0, 0, 0, '', '', '', '', '', '', '', '', '', '', '', '');" &
+            " INSERT INTO StationMaster (StationID, StationName, BillPrinter, CashDrawer, BCPrinterID, LocalKOT) VALUES (931, 'RPT1', 931, 0, 0, 0); INSERT INTO StreetMaster VALUES (931, 'Mill Road'); INSERT INTO LocalityMaster VALUES (931, 'Riverside');" &
             " INSERT INTO LocationMaster (LocationID, LocationName, LocationCode, CompanyName, StreetID, LocalityID) VALUES (931, 'Rpt Store', 'RS', 'Rpt Company', 931, 931), (930, 'Rpt Other', 'RO', 'Rpt Other', 931, 931);" &
             " INSERT INTO UserMaster (UserID, UserName) VALUES (931, 'Reporter'); INSERT INTO ModeOfPayment VALUES (1, 'Cash', 1, 0), (932, 'Rpt Card', 2, 0);" &
             " INSERT INTO DepartmentMaster VALUES (931, 'Rpt Dept'); INSERT INTO ProductGroupMaster VALUES (931, 'Rpt Group');" &
@@ -59,7 +61,7 @@ Public Class ReportTests
         Assert.Empty(shown)
         Dim file = spool & "FR6" & Station & "\RptPrinter." & name & ".1.txt"
         Dim text = IO.File.ReadAllText(file)
-        IO.File.Copy(file, "/tmp/rptdump_" & name & Guid.NewGuid().ToString("N").Substring(0, 4) & ".txt") : IO.File.Delete(file)
+        IO.Directory.Delete(spool, True)
         Return text
     End Function
 

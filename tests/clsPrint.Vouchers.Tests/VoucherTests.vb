@@ -233,17 +233,18 @@ Public Class VoucherTests
         Put("StockTransferHeader", "SerialNumber = 6115.0061", "(SerialNumber, VoucherID, VoucherDate, VchIDPrefix, VchIDYMD, VchNumber, FromLocationID, ToLocationID, FromWarehouseID, ToWarehouseID, StationID, UserID, Narration) VALUES " &
             "(6115.0061, 6178, '2026-03-06 09:00', 'ST', '', 22, 61, 62, 61, 62, 61, 61, 'For the branch')")
         Put("StockTransferDetail", "SerialNumber = 6115.0061", "(SerialNumber, SrlNo, ProductID, ProductChildID, Quantity, AlternateQty, AlternateUnitID, ConversionFactor) VALUES (6115.0061, 1, 'P61', 'P61-1', 4, 0, 61, 1)")
-        Dim options = Opt(OptionID.PrintHeaderOption, 0, OptionID.PrintMemoID, 1, OptionID.Print_YMD_inMemoID, 0, OptionID.PrintUserName, 1, OptionID.PrintQuantity, 1, OptionID.PrintItemRate, 1,
+        Dim options = Opt(OptionID.PrintHeaderOption, 0, OptionID.PrintMemoID, 1, OptionID.Print_YMD_inMemoID, 0, OptionID.PrintUserName, 1, OptionID.PrintSerialNumber, 57, OptionID.PrintUnitPOS, 58,
+                          OptionID.PrintDecimalPlaceQty, 115, OptionID.PrintQuantity, 1, OptionID.PrintItemRate, 1,
                           OptionID.PrintRate, CInt(OptionID.SellingPrice), OptionID.PrintAmount, 1, OptionID.PrintAmountInWord, 1, OptionID.PrintNarration, 1)
         p.InventoryVoucherPrint(6114.0061, TransactionEntry.Purchase, con, Station, options, "dd/MM/yyyy", 61)
         p.InventoryVoucherPrint(6115.0061, TransactionEntry.StockTransfer, con, Station, options, "dd/MM/yyyy", 61)
         Dim purchase = Spool("Pur6114")
-        For Each s In {"Acme Traders", "Memo# PU/21", "05/03/2026", "Op: clerk", "Leather Co", "3 Hide Street", "Kanpur-208001", "Boots", "10.00", "100.00", "1000.00", "1050.00",
+        For Each s In {"Acme Traders", "Memo# PU/21", "05/03/2026", "Op: clerk", "Leather Co", "3 Hide Street", "Kanpur-208001", "1 Boots 10.00 100.00 1000.00", "- 10.00 1000.00 -", "Total 1050.00",
                        "(Rupees One Thousand Fifty Only)", "VAT Analysis", "VAT 5%", "50.00", "Narration : First lot"}
             Assert.Contains(s, purchase)
         Next
         Dim transfer = Spool("St6115")
-        For Each s In {"Acme Traders", "Warehouse: Main Store", "Memo# ST/22", "Acme Branch", "Warehouse: Back Room", "Boots", "4.00", "150.00", "600.00", "(Rupees Six Hundred Only)", "For the branch"}
+        For Each s In {"Acme Traders", "Warehouse: Main Store", "Memo# ST/22", "Acme Branch", "Warehouse: Back Room", "1 Boots 4.00 150.00 600.00", "- 4.00 600.00 -", "(Rupees Six Hundred Only)", "For the branch"}
             Assert.Contains(s, transfer)
         Next
     End Sub

@@ -1,0 +1,58 @@
+''' <summary>HTML receipts from OPOS-coded text, and their barcode images.</summary>
+Public Class HtmlReceiptTests
+    Private Shared ReadOnly Esc As String = ChrW(27)
+    Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "html" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
+
+    ''' <summary>A bill as the printing code spools it for an OPOS printer: styled lines, a barcode line, a cut, a second slip.</summary>
+    Private Shared ReadOnly Receipt As String = String.Join(vbCrLf, {
+        Esc & "|cA" & Esc & "|bC" & "CAFE ROMA",
+        Esc & "|N" & Esc & "|lA" & "Tea x2  40.00",
+        "----------",
+        Esc & "|bC" & "TOTAL" & Esc & "|2C" & "40.00",
+        ChrW(&H1D) & "w" & ChrW(2) & ChrW(&H1D) & "k" & ChrW(73) & "{A" & "B0042",
+        Esc & "|fP",
+        "Token 7"})
+
+    Public Sub New()
+        Directory.CreateDirectory(dir)
+    End Sub
+
+    Private Shared Function Decode(png As Byte()) As String
+        Using bmp As New Bitmap(New MemoryStream(png))
+            Assert.Equal(Imaging.ImageFormat.Png, bmp.RawFormat)
+            Dim result = New ZXing.BarcodeReader With {.AutoRotate = True, .Options = New ZXing.Common.DecodingOptions With {.TryHarder = True}}.Decode(bmp)
+            Return result.BarcodeFormat.ToString() & ":" & result.Text
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub OposReceiptBecomesHtmlDocumentsWithTheirBarcode()
+        Dim opos = dir & "bill.txt"
+        File.WriteAllText(opos, Receipt)
+        Dim docs = New HtmlPrintUtils().ConvertHtml(opos).Split({"&&"}, StringSplitOptions.None)
+        Assert.Equal(2, docs.Length)
+        For Each part In {"<span class=""text-center text-bold"" >CAFE ROMA</span>", "<span class=""text-left text-normal"" >Tea x2  40.00</span>",
+                          "section-separator"" >----------</span>", "<td class=""text-left text-bold"" >TOTAL</td><td style=""text-align:right;"" class=""text-left text-double-width"" >40.00</td>",
+                          "<span class=""text-normal"" >B0042</span>"}
+            Assert.Contains(part, docs(0))
+        Next
+        Assert.Contains(">Token 7</span>", docs(1))
+        Assert.All(docs, Sub(d) Assert.EndsWith("</html>", d))
+        Dim image = Regex.Match(docs(0), "base64,([^""]+)").Groups(1).Value
+        Assert.Equal("CODE_128:B0042", Decode(Convert.FromBase64String(image)))
+
+        ' Saved as one file per slip.
+        New HtmlPrintUtils().ConvertAndSaveHtml(opos, dir & "bill.html")
+        Assert.Equal(docs, {File.ReadAllText(dir & "bill_doc_0.html"), File.ReadAllText(dir & "bill_doc_1.html")})
+
+        ' The barcode files a label or receipt embeds: Code 39 and Code 128, across and turned upright.
+        Dim code39 = BarcodeUtils.GetBarcodeFile("TEA-42", BarcodeUtils.BarcodeType.Code39, BarcodeUtils.BarcodeOriantation.Vartical)
+        Dim code128 = BarcodeUtils.GetBarcodeFile("Tea 42", BarcodeUtils.BarcodeType.Code128)
+        Assert.Equal({"CODE_39:TEA-42", "CODE_128:Tea 42"}, {Decode(File.ReadAllBytes(code39)), Decode(File.ReadAllBytes(code128))})
+        Using upright As Image = Image.FromFile(code39)
+            Assert.Equal(New Size(110, 420), upright.Size)
+        End Using
+        ' Code 39 has no lower case letters.
+        Assert.Equal("", BarcodeUtils.GetBarcodeFile("tea", BarcodeUtils.BarcodeType.Code39))
+    End Sub
+End Class
