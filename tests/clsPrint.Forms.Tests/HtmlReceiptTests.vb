@@ -29,7 +29,8 @@ Public Class HtmlReceiptTests
     Public Sub OposReceiptBecomesHtmlDocumentsWithTheirBarcode()
         Dim opos = dir & "bill.txt"
         File.WriteAllText(opos, Receipt)
-        Dim docs = New HtmlPrintUtils().ConvertHtml(opos).Split({"&&"}, StringSplitOptions.None)
+        Dim utils As New HtmlPrintUtils
+        Dim docs = utils.ConvertHtml(opos).Split({"&&"}, StringSplitOptions.None)
         Assert.Equal(2, docs.Length)
         For Each part In {"<span class=""text-center text-bold"" >CAFE ROMA</span>", "<span class=""text-left text-normal"" >Tea x2  40.00</span>",
                           "section-separator"" >----------</span>", "<td class=""text-left text-bold"" >TOTAL</td><td style=""text-align:right;"" class=""text-left text-double-width"" >40.00</td>",
@@ -38,11 +39,11 @@ Public Class HtmlReceiptTests
         Next
         Assert.Contains(">Token 7</span>", docs(1))
         Assert.All(docs, Sub(d) Assert.EndsWith("</html>", d))
-        Dim image = Regex.Match(docs(0), "base64,([^""]+)").Groups(1).Value
-        Assert.Equal("CODE_128:B0042", Decode(Convert.FromBase64String(image)))
+        Dim png = Regex.Match(docs(0), "base64,([^""]+)").Groups(1).Value
+        Assert.Equal("CODE_128:B0042", Decode(Convert.FromBase64String(png)))
 
         ' Saved as one file per slip.
-        New HtmlPrintUtils().ConvertAndSaveHtml(opos, dir & "bill.html")
+        utils.ConvertAndSaveHtml(opos, dir & "bill.html")
         Assert.Equal(docs, {File.ReadAllText(dir & "bill_doc_0.html"), File.ReadAllText(dir & "bill_doc_1.html")})
 
         ' The barcode files a label or receipt embeds: Code 39 and Code 128, across and turned upright.

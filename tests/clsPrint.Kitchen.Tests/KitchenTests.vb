@@ -127,7 +127,12 @@ Public Class KitchenTests
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FormatFiles", "Coupon.txt"), spool & "FormatFiles/Coupon.txt")
         Dim billRows = clsDataAccess.ExecuteDataSet(con, printer.PrintingQuery("", "Sale", True, CDbl(Bill)) & " WHERE D.SerialNumber = " & Bill & " ORDER BY D.SrlNo")
         text = Plain(printer.ProductCoupon(billRows, CDbl(Bill), "KBillPrn", "KPOS", 211, text))
-        File.WriteAllText("/tmp/sql_kitchen/out.txt", text)
+        For Each part In {" Tandoor", "Anna                 Spice Route", "2  Paneer Tikka", "  Extra Spicy", "3  Butter Naan", "Bill# 9101", "Table# T5",
+                          "Memo No : 9101", "Order#         1 Qty: 9 Amount: 600.00", "Total Qty: 9 Amount: 600.00", "Pkt: 1 of 3", "Pkt: 3 of 3"}
+            Assert.Contains(part, text)
+        Next
+        Assert.DoesNotContain("Lime Soda", text)                                 ' no counter, no coupon line
+        Assert.Equal(2, Regex.Matches(text, "Memo# 9101  01/05/2024 12:30\r?\nFor Ravi \(12.000 points\)").Count)   ' product coupon per unit
     End Sub
 
     <Fact>
@@ -150,14 +155,22 @@ Public Class KitchenTests
             "WHERE D.SerialNumber = " & Bill & " AND D.SaleType = 4) AS X INNER JOIN ProductDetail AS PD ON PD.ProductID = X.ProductID"
         printer.PrintKOTProduction(CDbl(Bill), query, con, "KPOS", "dd/MM/yyyy", "HH:mm", PosOptions, VoucherOptions, 1)
         Dim files = Spooled()
-        File.WriteAllText("/tmp/sql_kitchen/out.txt", String.Join(vbLf & "=====" & vbLf, files.Select(Function(kv) kv.Key & vbLf & kv.Value)))
+        Assert.Equal({"FR6KChef/BarPrn.K29101.1.txt", "FR6KChef/GrillPrn.K19101.1.txt"}, files.Keys.OrderBy(Function(k) k))
+        Dim grill = files("FR6KChef/GrillPrn.K19101.1.txt")
+        For Each part In {"Production# 9101", "Order By: anna", "2   Paneer Tikka", "3   Butter Naan"}
+            Assert.Contains(part, grill)
+        Next
+        Assert.DoesNotContain("Lime Soda", grill)
+        Assert.Contains("4   Lime Soda", files("FR6KChef/BarPrn.K29101.1.txt"))
     End Sub
 
     <Fact>
     Public Sub SpoolFilesComeFromTextTablesAndCompressedRows()
         Dim kotData As DataTable = Nothing
         Assert.True(printer.PrintKOT(CDbl(Bill), con, "KPOS", PosOptions, VoucherOptions, 1, 1, 1, 1, 1, bDirectAccess:=True, KOTData:=kotData))
-        Assert.Empty(Spooled())
+        Assert.Empty(Spooled())                                                  ' a table instead of files
+        Assert.Equal({"GrillPrn KChef 77 K 2   Paneer Tikka", "BarPrn KChef 78 K 4   Lime Soda"}, kotData.Rows.Cast(Of DataRow).
+                     Select(Function(r) String.Join(" ", r("PrinterName"), r("StationName"), r("KotNumber"), r("PrintCase"), Regex.Match(Plain(r("printData")), "\d   \w+ \w+").Value)))
         Dim returned As String = ""
         Assert.True(printer.MakePrintingFile("KPOS", "Total 600", "KBillPrn", 9101, "B", 0, "", "", Nothing, WebServicePrintResultType.StringData, returned))
         Assert.Equal("Total 600", returned)
@@ -172,6 +185,13 @@ Public Class KitchenTests
             Assert.Equal(2, Printing.DeCompressDataSet(bytes).Tables(0).Rows.Count)
             Assert.True(printer.MakePrintingFileLocal(bytes))
         End Using
-        File.WriteAllText("/tmp/sql_kitchen/out.txt", String.Join(vbLf & "=====" & vbLf, Spooled().Select(Function(kv) kv.Key & vbLf & kv.Value)))
+        Dim files = Spooled()
+        Assert.Equal({"FR6KChef/BarPrn.K78.1.dxt", "FR6KChef/BarPrn.K78.1.txt", "FR6KChef/GrillPrn.K77.1.txt", "FR6KPOS/KBillPrn.T0.1.txt"}, files.Keys.OrderBy(Function(k) k))
+        For Each row As DataRow In kotData.Rows
+            Assert.StartsWith(Plain(row("printData")), files("FR6" & row("StationName") & "/" & row("PrinterName") & ".K" & row("KotNumber") & ".1.txt"))
+        Next
+        Assert.Contains("3   Butter Naan", files("FR6KChef/GrillPrn.K77.1.txt"))
+        Assert.Contains("4   Lime Soda", files("FR6KChef/BarPrn.K78.1.txt"))
+        Assert.Contains("Check Bill printer KBillPrn on KPOS", files("FR6KPOS/KBillPrn.T0.1.txt"))
     End Sub
 End Class

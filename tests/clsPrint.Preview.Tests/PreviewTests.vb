@@ -2,7 +2,6 @@
 Public Class PreviewTests
     Private Const Bill As String = "9001.0001"
     Private ReadOnly conString As String = ConfigurationManager.AppSettings("ConnectionString")
-    Private ReadOnly printer As New Printing
 
     Public Sub New()
         Printing.ServerLocation = AppDomain.CurrentDomain.BaseDirectory
@@ -19,6 +18,7 @@ Public Class PreviewTests
     Private Function Preview(report As Integer, Optional attachment As EmailAttachmentType = EmailAttachmentType.None, Optional fastPrint As Boolean = False,
                              Optional design As String = "") As List(Of Form)
         Dim opened As New List(Of Form)
+        Dim printer As New Printing ' made on the thread that shows its windows
         Using closer As New Timer With {.Interval = 300}
             AddHandler closer.Tick, Sub()
                                         For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible).ToList()

@@ -53,9 +53,10 @@ Public Class VoucherTests
         Dim messages As New List(Of String)
         Using t As New Timer With {.Interval = 200}
             AddHandler t.Tick, Sub()
-                                   For Each f In Application.OpenForms.Cast(Of Form).ToList()
+                                   ' Shown ends by setting the Text; the first button is OK.
+                                   For Each f In Application.OpenForms.OfType(Of frmMessageBox).Where(Function(x) x.Text <> "").ToList()
                                        messages.Add(CStr(f.Tag))
-                                       f.Close()
+                                       CType(f.Controls("cmdButton1"), Button).PerformClick()
                                    Next
                                End Sub
             t.Start()
@@ -99,10 +100,11 @@ Public Class VoucherTests
         PutCardAndSale()
         Run(Sub() p.PrintCustStatement("CARD61", 1, con, Station, "61"))
         Dim text = Spool("Customer1")
-        For Each s In {"Acme Traders", "Stmt of Asha Mehta(CARD61 - 1)", "01/03/2026", "1000.00 Fill", "500.00 Refil", "02/03/2026", "-250.00 Sale", "-650.00 Refun", "650.00"}
+        For Each s In {"Acme Traders", "Stmt of Asha Mehta(CARD61 - 1)", "Sr Date Time Amount Parti", "01/03/2026", "1000.00 Fill", "500.00 Refil", "02/03/2026", "-250.00 Sale", "-650.00 Refun", "650.00"}
             Assert.Contains(s, text)
         Next
         Dim detail = p.CreateCustStatement(con, "CARD61", False, IsDetail:=True, iCardSerial:=1)
+        Assert.Matches("Sr\s+Qty\s+Amount\s+Item", detail)
         Assert.Contains("Sale# S/12", detail)
         Assert.Contains("200.00 Boots", detail)
         Assert.Contains("50.00 Belt", detail)
@@ -184,12 +186,12 @@ Public Class VoucherTests
         PutCardAndSale()
         Run(Sub()
                 For Each serial In {6111.0061, 6112.0061, 6113.0061}
-                    p.PrintPrepaidTransaction(serial, 100, con, Station, Opt(OptionID.PrintAmountInWord, 1), "", "dd/MM/yyyy", 61)
+                    p.PrintPrepaidTransaction(serial, 100, con, Station, Opt(OptionID.PrintAmountInWord, 1), Opt(OptionID.PrintOnRefund, 1), "dd/MM/yyyy", 61)
                 Next
             End Sub)
         For Each v In {({"Pre6111", "Fill", "Memo# PP/11", "1000.00", "Security Deposit", "100.00", "Amount Activated", "900.00", "(Rupees One Thousand Only)"}),
                        ({"Pre6112", "Refill", "Memo# PP/12", "500.00", "Old Balance", "150.00", "Available Amount", "650.00", "(Rupees Five Hundred Only)"}),
-                       ({"Pre6113", "Refund", "Memo# PP/13", "Unused Amount", "550.00", "Total Refund", "650.00", "(Rupees Six Hundred Fifty Only)"})}
+                       ({"Pre6113", "Refund", "Memo# PP/13", "Stmt of Asha Mehta(CARD61 - 1)", "-250.00 Sale", "Unused Amount", "550.00", "Total Refund", "650.00", "(Rupees Six Hundred Fifty Only)"})}
             Dim text = Spool(v(0))
             For Each s In v.Skip(1).Concat({"Acme Traders", "Card: CARD61(1)", "Ms. Asha Mehta", "User: clerk"})
                 Assert.Contains(s, text)
