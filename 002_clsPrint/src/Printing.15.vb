@@ -311,7 +311,7 @@ Partial Public Class Printing
 
             ' The narration wraps to the width left after the 11-character "Narration: " label.
             strDesc = strDesc & vbCrLf & AssignCmd(Printing.Command.None, True, False) & "Narration: " & BreakString(dsVoucher.Tables(0).Rows(0)("Narration").ToString, iCol - "Narration: ".Length, 0, " ", vbCrLf, "", "") & vbCrLf
-            ' The line is restored to full width because the payment block shortened strTotoALine.
+            ' The line is restored to full width because the receipt block shortened strTotoALine.
             strTotoALine = New String("-", iCol)
             strDesc = strDesc & strTotoALine & vbCrLf & "Prepared by: " & dsVoucher.Tables(0).Rows(0)("UserPrintName").ToString() & vbCrLf
 

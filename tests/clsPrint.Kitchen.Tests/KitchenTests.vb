@@ -77,6 +77,12 @@ Public Class KitchenTests
     End Function
 
     <Fact>
+    Public Sub Guard()
+        Printing.ServerLocation = Nothing
+        printer.PrintKOT(CDbl(Bill), con, "KPOS", PosOptions, VoucherOptions, 1, 1, 1, 1, 1)
+    End Sub
+
+    <Fact>
     Public Sub SettingsFollowTheStationAndTheDevice()
         printer.SetVariables(con, "KPOS", PosOptions, VoucherOptions)
         Assert.Equal({"KChef", "KPOS"}, Printing.rsStation.Tables(0).Select("StationID IN (1, 72)", "StationName").Select(Function(r) r("StationName")))

@@ -65,6 +65,14 @@ Public Class LabelTests
 
     <Fact>
     Public Sub PurchaseTicket()
+        Dim t As New System.Windows.Forms.Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               For Each f As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms
+                                   Console.WriteLine("DIALOG: " & CStr(f.Tag))
+                                   f.Controls("cmdButton1").PerformClick() : t.Dispose() : Exit For
+                               Next
+                           End Sub
+        t.Start()
         printer.PrintBarcodeLabelInDOS("40~41.0001~", con, "LPOS")
         Dim text = Spooled("B41PT")
         Console.WriteLine(text)
