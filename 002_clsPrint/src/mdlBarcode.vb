@@ -894,7 +894,7 @@ NewBarcodeProcess:
                                 strOutFile = strOutFile & strNormalLABELClosing
                                 Exit While
                             Else
-                                K = j + 1 : j = K
+                                K = j + 1 : j = K + iQty(i) + lngVval - 1
                                 ReplaceValuesInArray(strTempArray, K, j)
                                 K = j + 1 : j = iColumns - 1
                                 ReplaceValuesInArray(strTempArray, K, j, "Waste Label")
@@ -1959,8 +1959,6 @@ ErrHandeler:
 
         lngQty = 0 : strReturn = "" : lngVval = 0
 
-        lngQty = (1 * lngLabelsCopyQty)
-
         On Error GoTo ErrHandeler
 
         InitFusionPrinterVariables(strConString, StationName, FusionPrinterType.FusionBarcode, 0, "")
@@ -1981,6 +1979,7 @@ ErrHandeler:
         If lngResult = 0 Then
             Exit Sub
         End If
+        lngQty = (1 * lngLabelsCopyQty)
 
         If strTransaction = "PurchaseTicket" Then  'Allocate values in Barocde Variable from DB
             SetBarcodeVariableValueForPurcahseTicket(strConString, StationName, dblPurchaseMemoSerialNumber, "PurchaseTicket")
@@ -2176,9 +2175,10 @@ ErrHandeler:
                                 strOutFile = strOutFile & strNormalLABELClosing
                                 Exit While
                             Else
-                                K = j + 1 : j = K + lngVval - 1
+                                K = j + 1 : j = K + lngQty(i) + lngVval - 1
 
                                 ReplaceValuesInArrayForCustomerTicket(strTempArray, K, j)
+                                ReplaceValuesInArrayForCustomerTicket(strTempArray, j + 1, iColumns - 1, "Waste Label")
                                 lngQ = 1
                                 strNormalLABEL = Replace(strLabelInitialize, strLabelPrintQty, PadCharacter(lngQ, 4, "0", FillDirection.FillAtLeft))
                                 strOutFile = strOutFile & strNormalLABEL
@@ -2251,7 +2251,7 @@ ErrHandeler:
 
         'CUSTOMER TICKET
         Dim clsPrint1 As New Printing
-        clsPrint1.MakePrintingFile(strPrinterComputerName, strOutFile, strPrinterName, 10, "B" & strCustomerCode(i - 1), iNoOfCopies, "Cu")
+        clsPrint1.MakePrintingFile(strPrinterComputerName, strOutFile, strPrinterName, 10, "B" & strCustomerCode(UBound(strCustomerCode)), iNoOfCopies, "Cu")
         Dim intInd As Integer = 0
         FileClose(intInFileNumber)
         ClearAllVariables()

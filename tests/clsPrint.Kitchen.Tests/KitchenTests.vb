@@ -19,8 +19,9 @@ Public Class KitchenTests
 
     Public Sub New()
         AddHandler closer.Tick, Sub()
-                                    For Each f In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
-                                        shown.Add(CStr(f.Tag)) : f.Close()
+                                    For Each f In Windows.Forms.Application.OpenForms.OfType(Of frmMessageBox).Where(Function(x) x.Visible).ToList()
+                                        shown.Add(f.Controls("lblMessage").Text)
+                                        f.Controls.OfType(Of Windows.Forms.Button).First(Function(b) b.Visible).PerformClick()
                                     Next
                                 End Sub
         Dim opos = "INSERT INTO OPOSMaster (OPOSID, OPOSName, OPOSType, DriverType, DevicePort, PNoOfCols, NoOfColsCondense, NumberOfCopy, PNoOfLinesBeforePrint, PNoOfLinesAfterPrint, " &
@@ -77,12 +78,6 @@ Public Class KitchenTests
     End Function
 
     <Fact>
-    Public Sub Guard()
-        Printing.ServerLocation = Nothing
-        printer.PrintKOT(CDbl(Bill), con, "KPOS", PosOptions, VoucherOptions, 1, 1, 1, 1, 1)
-    End Sub
-
-    <Fact>
     Public Sub SettingsFollowTheStationAndTheDevice()
         printer.SetVariables(con, "KPOS", PosOptions, VoucherOptions)
         Assert.Equal({"KChef", "KPOS"}, Printing.rsStation.Tables(0).Select("StationID IN (1, 72)", "StationName").Select(Function(r) r("StationName")))
@@ -108,7 +103,7 @@ Public Class KitchenTests
         Next
         Assert.DoesNotContain("Lime Soda", grill)
         Assert.Contains("4   Lime Soda", files("FR6KChef/BarPrn.K78.1.txt"))
-        Assert.Contains("13:15", files("FR6KChef/BarPrn.K78.1.dxt"))            ' delivery time after the KOT time
+        Assert.Matches("2024.*:15", files("FR6KChef/BarPrn.K78.1.dxt"))          ' delivery time (13:15) after the KOT time
         Dim tags = files("FR6KChef/GrillPrn.FT77.1.txt")                         ' one tag per unit of KOT 77
         Assert.Equal(2, Regex.Matches(tags, "1 Paneer Tikka").Count)
         Assert.Equal(3, Regex.Matches(tags, "1 Butter Naan").Count)

@@ -4,7 +4,7 @@ Public Class PreviewTests
     Private ReadOnly conString As String = ConfigurationManager.AppSettings("ConnectionString")
 
     Public Sub New()
-        Printing.ServerLocation = AppDomain.CurrentDomain.BaseDirectory
+        Printing.ServerLocation = Path.GetDirectoryName(Me.GetType().Assembly.Location) & "/"
         clsDataAccess.ExecuteNonQuery(conString,
             "DELETE FROM SaleHeader WHERE SerialNumber = " & Bill & "; DELETE FROM SaleDetail WHERE SerialNumber = " & Bill & "; " &
             "DELETE FROM ProductMaster WHERE ProductID IN ('PV1', 'PV2'); " &
