@@ -70,7 +70,7 @@ Partial Public Class Printing
 
                             'Open Date file
                             If System.IO.File.Exists(strFileName) Then
-                                My.Computer.FileSystem.DeleteFile(strFileName, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
+                                System.IO.File.Delete(strFileName)
                             End If
 
                             If strDateTime <> "" Then
@@ -93,7 +93,7 @@ Partial Public Class Printing
                             'Create File Name
                             strFileName = ServerLocation.ToString + "FR6" + strStationName + "\" + strPrinterName + "." + strPrintCase + CStr(iKOTNumber) + strTransaction + "." + CStr(iNoOfCopies) & ".txt"
                             If System.IO.File.Exists(strFileName) Then
-                                My.Computer.FileSystem.DeleteFile(strFileName, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
+                                System.IO.File.Delete(strFileName)
                             End If
 
                             ' Open a file stream for buffered Writing
@@ -172,7 +172,7 @@ Partial Public Class Printing
 
                     'Open Date file
                     If System.IO.File.Exists(strFileName) Then
-                        My.Computer.FileSystem.DeleteFile(strFileName, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
+                        System.IO.File.Delete(strFileName)
                     End If
 
                     If strDateTime <> "" Then
@@ -197,7 +197,7 @@ Partial Public Class Printing
                     strRightFileName = ServerLocation.ToString + "FR6" + strStationName + "\" + strPrinterName + "." + strPrintCase + CStr(iKOTNumber) + strTransaction + "." + CStr(iCopyCount) + ".txt"
 
                     If System.IO.File.Exists(strFileName) Then
-                        My.Computer.FileSystem.DeleteFile(strFileName, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
+                        System.IO.File.Delete(strFileName)
                     End If
                     ' Open a file stream for buffered Writing
                     fssec = New FileSecurity
