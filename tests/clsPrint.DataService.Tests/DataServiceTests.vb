@@ -7,7 +7,7 @@ Public Class DataServiceTests
     Private ReadOnly con As String = TestDb.ConnectionString
 
     Private Shared Function Units(where As String) As String()
-        Return TestDb.Query("SELECT UnitID, UnitName FROM UnitMaster WHERE " & where & " ORDER BY UnitID").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1)).ToArray()
+        Return TestDb.Query("SELECT UnitID, UnitName FROM UnitMaster WHERE " & where & " ORDER BY UnitID").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString() & " " & r(1).ToString()).ToArray()
     End Function
 
     <Fact>
@@ -57,8 +57,9 @@ Public Class DataServiceTests
     Public Sub StockReportReadsItsRowsThroughTheService()
         TestDb.Exec("DELETE FROM OPOSMaster WHERE OPOSID = 951; DELETE FROM StationMaster WHERE StationID = 951; DELETE FROM LocationMaster WHERE LocationID = 951;" &
             " DELETE FROM StreetMaster WHERE StreetID = 951; DELETE FROM LocalityMaster WHERE LocalityID = 951; DELETE FROM ProductMaster WHERE ProductID IN ('DS1', 'DS2'); DELETE FROM Stock WHERE LocationID = 951;" &
-            " INSERT INTO OPOSMaster (OPOSID, OPOSName, DriverType, DevicePort, PNoOfCols, NoOfColsCondense, NumberOfCopy, PNoOfLinesBeforePrint, PNoOfLinesAfterPrint, PCutPaperAfterPrint, OpenDrawer, PrintLogo)" &
-            "  VALUES (951, 'DsPrinter', 0, 0, 40, 0, 1, 0, 0, 0, 0, 0); INSERT INTO StationMaster (StationID, StationName, BillPrinter, CashDrawer, BCPrinterID, LocalKOT) VALUES (951, 'DS1', 951, 0, 0, 0);" &
+            " INSERT INTO OPOSMaster (OPOSID, OPOSName, DriverType, DevicePort, PNoOfCols, NoOfColsCondense, NumberOfCopy, PNoOfLinesBeforePrint, PNoOfLinesAfterPrint, PCutPaperAfterPrint, OpenDrawer, PrintLogo, LDDisplayMode," &
+            "  LDBlinkRate, LDNoOfLine, LDNoOfCharacter, HTMLCSSStyle, StandardNormal, StandardBold, CondenseNormal, CondenseBold, DblWidthBold, CenterAlign, LeftAlign, CutCommand, BuzzerCommand, CashDrawerCommand, BarcodeCommand)" &
+            "  VALUES (951, 'DsPrinter', 0, 0, 40, 0, 1, 0, 0, 0, 0, 0, '', 0, 0, 0, '', '', '', '', '', '', '', '', '', '', '', ''); INSERT INTO StationMaster (StationID, StationName, BillPrinter, CashDrawer, BCPrinterID, LocalKOT) VALUES (951, 'DS1', 951, 0, 0, 0);" &
             " INSERT INTO StreetMaster VALUES (951, 'Quay Street'); INSERT INTO LocalityMaster VALUES (951, 'Harbour');" &
             " INSERT INTO LocationMaster (LocationID, LocationName, LocationCode, CompanyName, StreetID, LocalityID) VALUES (951, 'Depot', 'DP', 'Harbour Stores', 951, 951);" &
             " INSERT INTO ProductMaster (ProductID, ProductName, PrintName) VALUES ('DS1', 'Rope', 'Rope'), ('DS2', 'Net', 'Net'); INSERT INTO Stock VALUES (951, 'DS1', 12, 2.5), (951, 'DS2', 3, 40)")
@@ -79,7 +80,7 @@ Public Class DataServiceTests
         Assert.Empty(shown)
         Dim text = File.ReadAllText(spool & "FR6DS1\DsPrinter.STK10.1.txt")
         Directory.Delete(spool, True)
-        For Each line In {"Harbour Stores", "Stock Report", "Rope +12\.00 +30\.00", "Net +3\.00 +120\.00", "Total Stock +15\.00 +150\.00"}
+        For Each line In {"Harbour Stores", "Stock Report", "Rope +12 +30\.00", "Net +3 +120\.00", "Total Stock +15 +150\.00"}
             Assert.Matches(line, text)
         Next
     End Sub

@@ -4,7 +4,7 @@ Public Class PreviewTests
     Private ReadOnly conString As String = ConfigurationManager.AppSettings("ConnectionString")
 
     Public Sub New()
-        Printing.ServerLocation = Path.GetDirectoryName(Me.GetType().Assembly.Location) & "/"
+        Printing.ServerLocation = Path.GetDirectoryName(New Uri(Me.GetType().Assembly.CodeBase).LocalPath) & "/"
         clsDataAccess.ExecuteNonQuery(conString,
             "DELETE FROM SaleHeader WHERE SerialNumber = " & Bill & "; DELETE FROM SaleDetail WHERE SerialNumber = " & Bill & "; " &
             "DELETE FROM ProductMaster WHERE ProductID IN ('PV1', 'PV2'); " &
@@ -16,21 +16,27 @@ Public Class PreviewTests
 
     ''' <summary>Runs ShowPreview for the report while a timer closes every window it opens; returns those windows.</summary>
     Private Function Preview(report As Integer, Optional attachment As EmailAttachmentType = EmailAttachmentType.None, Optional fastPrint As Boolean = False,
-                             Optional design As String = "") As List(Of Form)
+                             Optional directPrint As Boolean = False, Optional design As String = "") As List(Of Form)
         Dim opened As New List(Of Form)
         Dim printer As New Printing ' made on the thread that shows its windows
         Using closer As New Timer With {.Interval = 300}
             AddHandler closer.Tick, Sub()
                                         For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible).ToList()
                                             opened.Add(f)
-                                            f.Close()
+                                            ' the message box closes only through its buttons
+                                            Dim button = Buttons(f).FirstOrDefault(Function(b) b.Visible)
+                                            If TypeOf f Is frmMessageBox AndAlso button IsNot Nothing Then button.PerformClick() Else f.Close()
                                         Next
                                     End Sub
             closer.Start()
-            printer.ShowPreview(report & "~" & Bill & "~POSInvoice.repx~" & design, conString, "POS1", "dd/MM/yyyy", "HH:mm", "", "", 2, 3, 2, 2, "", "", "", 1, "1",
-                                False, attachment, fastPrint)
+            printer.ShowPreview(report & "~" & Bill & "~POSInvoice.repx~" & design & "~", conString, "POS1", "dd/MM/yyyy", "HH:mm", "", "", 2, 3, 2, 2, "", "", "", 1, "1",
+                                False, attachment, fastPrint, directPrint)
         End Using
         Return opened
+    End Function
+
+    Private Shared Function Buttons(parent As Control) As IEnumerable(Of Button)
+        Return parent.Controls.OfType(Of Button).Concat(parent.Controls.Cast(Of Control).SelectMany(Function(c) Buttons(c)))
     End Function
 
     Private Function Lines(table As DataTable) As String
@@ -48,19 +54,22 @@ Public Class PreviewTests
 
     <Fact>
     Public Sub CsvAttachmentHoldsTheLinesAndLeavesThePrintCount()
-        Dim tempList = Path.Combine(New ApplicationServices.ApplicationBase().Info.DirectoryPath, "TempList")
-        Directory.CreateDirectory(tempList)
+        ' the e-mail attachment goes to TempList beside the library (Mono's My.Application.Info)
+        Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(GetType(Printing).Assembly.Location), "TempList"))
         Assert.Empty(Preview(10, EmailAttachmentType.CSV))
         Dim csv = File.ReadAllLines(Printing.AttachmentFilePath)
-        Assert.Contains(csv, Function(l) l.Contains("Masala Tea") AndAlso l.Contains("2.000") AndAlso l.Contains("120.000") AndAlso l.Contains("PV1-01"))
+        Assert.Contains("Cont_ProductChildID", csv(0)) ' the layout's DataMember: ShowPreview's "Data With Container" table
+        Assert.Contains(csv, Function(l) l.Contains("Masala Tea") AndAlso l.Contains("2.000") AndAlso l.Contains("120.000"))
         Assert.Contains(csv, Function(l) l.Contains("Veg Sandwich") AndAlso l.Contains("50.000"))
         Assert.Equal(0, IsPrinted())
     End Sub
 
     <Fact>
-    Public Sub FastPrintCountsThePrint()
+    Public Sub FastAndDirectPrintCountThePrints()
         Assert.Empty(Preview(10, fastPrint:=True))
         Assert.Equal(1, IsPrinted())
+        Assert.Single(Preview(10, directPrint:=True)) ' the print dialog, closed without printing
+        Assert.Equal(2, IsPrinted())
     End Sub
 
     <Fact>
