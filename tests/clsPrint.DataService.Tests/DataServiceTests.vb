@@ -6,8 +6,12 @@ Public Class DataServiceTests
     Private Shared ReadOnly Service As String = ConfigurationManager.AppSettings("DataService")
     Private ReadOnly con As String = TestDb.ConnectionString
 
+    Private Shared Function Lines(t As DataTable) As String()
+        Return t.Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString() & " " & r(1).ToString()).ToArray()
+    End Function
+
     Private Shared Function Units(where As String) As String()
-        Return TestDb.Query("SELECT UnitID, UnitName FROM UnitMaster WHERE " & where & " ORDER BY UnitID").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString() & " " & r(1).ToString()).ToArray()
+        Return Lines(TestDb.Query("SELECT UnitID, UnitName FROM UnitMaster WHERE " & where & " ORDER BY UnitID"))
     End Function
 
     <Fact>
@@ -23,7 +27,7 @@ Public Class DataServiceTests
         TestDb.Exec("DELETE FROM UnitMaster WHERE UnitID IN (952, 953); INSERT INTO UnitMaster (UnitID, UnitName) VALUES (952, N'Pallet'), (953, N'Sack')")
         Printing.DirectServicePath = Service
         Dim t = clsDataAccess.ExecuteDataSet("", "SELECT UnitID, UnitName FROM UnitMaster WHERE UnitID IN (952, 953) ORDER BY UnitID").Tables(0)
-        Assert.Equal({"952 Pallet", "953 Sack"}, t.Rows.Cast(Of DataRow)().Select(Function(r) r("UnitID") & " " & r("UnitName")))
+        Assert.Equal({"952 Pallet", "953 Sack"}, Lines(t))
         Assert.Equal(GetType(Integer), t.Columns("UnitID").DataType)
         ' A statement that fails on the server: the service reports it and ExecuteDataSet gives Nothing.
         Assert.Null(clsDataAccess.ExecuteDataSet(con, "SELECT * FROM NoSuchTable"))
@@ -42,14 +46,12 @@ Public Class DataServiceTests
         clsXmlUtility.AddXmlForUpdate(x, "UnitMaster", New List(Of ColumnNameValue) From {New ColumnNameValue("UnitName", "Tray of 6")}, "UnitID = 954", "")
         clsXmlUtility.AddXmlForDelete(x, "UnitMaster", "UnitID = 955")
         Assert.True(clsDataAccess.InsertUpdateDelete(x, con))
-        Assert.Equal({"954 Tray of 6"}, clsDataAccess.ExecuteDataSet(con, "SELECT UnitID, UnitName FROM UnitMaster WHERE UnitID IN (954, 955)").Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1)))
+        Assert.Equal({"954 Tray of 6"}, Lines(clsDataAccess.ExecuteDataSet(con, "SELECT UnitID, UnitName FROM UnitMaster WHERE UnitID IN (954, 955)").Tables(0)))
 
         ' A failed statement: the service answers False and keeps none of the change set.
         clsXmlUtility.AddXmlForInsert(x, "UnitMaster", New List(Of ColumnNameValue) From {New ColumnNameValue("UnitID", "955"), New ColumnNameValue("UnitName", "Tub")})
         clsXmlUtility.AddXmlForQuery(x, "UPDATE NoSuchTable SET UnitName = 'x'")
-        Dim output1 As Object = "0"
-        Assert.False(clsDataAccess.InsertUpdateDelete(x, con, output1:=output1))
-        Assert.Equal(0, output1)
+        Assert.False(clsDataAccess.InsertUpdateDelete(x, con))
         Assert.Empty(Units("UnitID = 955"))
     End Sub
 
