@@ -2,8 +2,11 @@ Partial Public Class Printing
     ''' <summary>
     ''' Builds the batch whose result sets ShowPreview binds for the report named by strTag: one
     ''' SELECT per result set, in the order of ShowPreview's hshTable for the tag, then the row that
-    ''' ShowPreview names "Session Detail". Built for the POS invoice (tag 10); tag 37 runs
-    ''' sp_TouchPOSBillPrint in ShowPreview itself, and other tags have no query here.
+    ''' ShowPreview names "Session Detail". Tag 37 runs sp_TouchPOSBillPrint in ShowPreview itself.
+    ''' Sale documents read their header and line tables, accounting vouchers TransactionMaster and
+    ''' TransactionChild, and labels of masters (no serial number) the IDs listed in strHeader, e.g.
+    ''' "'C1', 'C2'" or "C1,C2". Reports built by ShowPreview's later blocks (ledgers, attendance,
+    ''' reservations, e-mailed reports) have no query here.
     ''' </summary>
     Private Function GetPreviewQuery(ByVal strTag As String, ByVal strConstring As String, ByVal StationName As String, ByVal MainDateDisplayFormat As String, _
                                      ByVal MainTimeDisplayFormat As String, ByVal WindowsPrintOption As String, ByVal VoucherOption As String, _
@@ -11,37 +14,115 @@ Partial Public Class Printing
                                      ByVal DigitAfterDecimalTax As Integer, ByVal DateRptFrom As String, ByVal DateRFrom As String, ByVal DateRptTo As String, _
                                      ByVal MLCurrentLocation As Integer, ByVal MLReportLocation As String, ByVal dblSerialNumber As Double, ByVal strHeader As String, _
                                      ByVal strCouponString As String, ByVal iBilledTo As Integer, ByVal strSessionID As String) As String
-        If CInt(strTag) <> 10 Then Throw New NotSupportedException("No preview query for report " & strTag)
         Dim s As String = dblSerialNumber.ToString(Globalization.CultureInfo.InvariantCulture)
-        Dim sets As String() = {
-            "SELECT H.SerialNumber, H.VoucherID, H.VchIDPrefix, H.VchNumber, H.VoucherDate, H.CustomerID, H.TableName, H.QtyTotal, H.TaxTotal, H.SubTotal, " &
-                "H.RoundOffAmt, H.BillAmount, H.IsPrinted AS ReprintOPT, U.UserName, D.SrlNo, D.ProductID, ISNULL(D.ProductChildID, '') AS ProductChildID, " &
-                "P.ProductName, P.PrintName, D.Quantity, D.SaleRate, D.DiscountFinal, D.TaxRate, D.TaxAmount, D.FinalSaleAmount, D.Remarks " &
-                "FROM SaleHeader AS H INNER JOIN SaleDetail AS D ON D.SerialNumber = H.SerialNumber LEFT JOIN ProductMaster AS P ON P.ProductID = D.ProductID " &
-                "LEFT JOIN UserMaster AS U ON U.UserID = H.UserID WHERE H.SerialNumber = " & s & " ORDER BY D.SrlNo",
-            "SELECT L.* FROM LocationDetail AS L INNER JOIN SaleHeader AS H ON H.LocationID = L.LocationID WHERE H.SerialNumber = " & s,
-            "SELECT D.SerialNumber, T.TaxName, D.TaxRate, SUM(D.FinalSaleAmount) AS TaxableAmount, SUM(D.TaxAmount) AS TaxAmount FROM SaleDetail AS D " &
-                "LEFT JOIN TaxMaster AS T ON T.TaxID = D.TaxID WHERE D.SerialNumber = " & s & " GROUP BY D.SerialNumber, T.TaxName, D.TaxRate",
-            "SELECT C.* FROM ProductChildDetail AS C WHERE C.ProductChildID IN (SELECT ProductChildID FROM SaleDetail WHERE SerialNumber = " & s & ")",
-            "SELECT SerialNumber, COUNT(DISTINCT ProductChildID) AS Containers, SUM(Quantity) AS Quantity FROM SaleDetail WHERE SerialNumber = " & s & " GROUP BY SerialNumber",
-            "SELECT CD.SerialNumber, CM.ChargesName, CD.Rate, CD.ChargesAmount FROM ChargesDetail AS CD INNER JOIN ChargesMaster AS CM ON CM.ChargesID = CD.ChargesID " &
-                "INNER JOIN SaleHeader AS H ON H.SerialNumber = CD.SerialNumber AND H.VoucherID = CD.VoucherID WHERE H.SerialNumber = " & s & " ORDER BY CD.ChargesSerialNumber",
-            "SELECT P.SerialNumber, P.CardSerial, M.MOPName, P.Amount FROM SalePayment AS P INNER JOIN ModeOfPayment AS M ON M.MOPID = P.MOPID " &
-                "WHERE P.SerialNumber = " & s & " AND P.CardSerial <> 0",
-            "SELECT P.SerialNumber, M.MOPName, P.Amount, P.TenderAmount, P.ReturnAmount FROM SalePayment AS P INNER JOIN ModeOfPayment AS M ON M.MOPID = P.MOPID " &
-                "WHERE P.SerialNumber = " & s,
-            "SELECT P.* FROM ProductDetail AS P WHERE P.ProductID IN (SELECT ProductID FROM SaleDetail WHERE SerialNumber = " & s & ")",
-            "SELECT C.* FROM CustomerDetail AS C INNER JOIN SaleHeader AS H ON H.CustomerID = C.CustomerID WHERE H.SerialNumber = " & s,
-            "SELECT SerialNumber, Packages FROM SaleHeader WHERE SerialNumber = " & s,
-            "SELECT D.SerialNumber, ISNULL(D.ProductChildID, '') AS ProductChildID, SP.SalesPersonName, SP.SalesPersonInitial FROM SaleDetail AS D " &
-                "INNER JOIN SalesPersonMaster AS SP ON SP.SalesPersonID = D.SalesPersonID WHERE D.SerialNumber = " & s,
-            "SELECT SerialNumber, -SUM(FinalSaleAmount) AS Amount FROM SaleDetail WHERE SerialNumber = " & s & " AND Quantity < 0 GROUP BY SerialNumber",
-            "SELECT '" & Replace(strSessionID, "'", "''") & "' AS SessionID, '" & Replace(StationName, "'", "''") & "' AS StationName, '" &
-                Replace(MainDateDisplayFormat, "'", "''") & "' AS DateFormat, '" & Replace(MainTimeDisplayFormat, "'", "''") & "' AS TimeFormat"}
-        ' In order: header (one row per bill line; ProductChildID never null, as the "Data With
-        ' Container" table reads it with CStr), company, tax, container detail and summary, charges,
-        ' gift vouchers (prepaid card payments), payments, product and customer fields, packages,
-        ' employees (sales person per line), credit note (returned lines), session.
-        Return String.Join("; ", sets)
+        Dim ids As String = "'" & String.Join("', '", Split(strHeader, ",").Select(Function(x) Replace(Trim(x).Trim("'"c), "'", "''"))) & "'"
+        ' {H}, {D} and {P} stand for the document's header, line and payment tables, {S} for its
+        ' serial number and {I} for the listed IDs; each branch below names its tables.
+        Dim h As String = "SaleHeader", d As String = "SaleDetail", p As String = "SalePayment"
+        Dim ofDoc = Function(col As String, tbl As String) "(SELECT " & col & " FROM " & tbl & " WHERE SerialNumber = {S})"
+        Dim fromLines As String = " FROM {H} AS H INNER JOIN {D} AS D ON D.SerialNumber = H.SerialNumber LEFT JOIN ProductMaster AS P ON P.ProductID = D.ProductID "
+        Dim byLine As String = " WHERE H.SerialNumber = {S} ORDER BY D.SrlNo"
+        ' One row per document line; ProductChildID is never null, as the "Data With Container"
+        ' table reads it with CStr. AccountID is the customer's account (AccountUDF).
+        Dim lines As String = "SELECT H.SerialNumber, H.VoucherID, H.VchIDPrefix, H.VchNumber, H.VoucherDate, H.CustomerID, C.AccountID, H.BillAmount, U.UserName, " &
+            "D.SrlNo, D.ProductID, ISNULL(D.ProductChildID, '') AS ProductChildID, P.ProductName, P.PrintName, D.Quantity, D.SaleRate, D.DiscountFinal, D.FinalSaleAmount" &
+            fromLines & "LEFT JOIN CustomerDetail AS C ON C.CustomerID = H.CustomerID LEFT JOIN UserMaster AS U ON U.UserID = H.UserID" & byLine
+        Dim company As String = "SELECT L.* FROM LocationDetail AS L WHERE L.LocationID IN " & ofDoc("LocationID", "{H}")
+        Dim tax As String = "SELECT D.SerialNumber, T.TaxName, D.TaxRate, SUM(D.FinalSaleAmount) AS TaxableAmount, SUM(D.TaxAmount) AS TaxAmount FROM {D} AS D " &
+            "LEFT JOIN TaxMaster AS T ON T.TaxID = D.TaxID WHERE D.SerialNumber = {S} GROUP BY D.SerialNumber, T.TaxName, D.TaxRate"
+        Dim containers As String = "SELECT C.* FROM ProductChildDetail AS C WHERE C.ProductChildID IN " & ofDoc("ProductChildID", "{D}")
+        Dim summary As String = "SELECT SerialNumber, COUNT(DISTINCT ProductChildID) AS Containers, SUM(Quantity) AS Quantity FROM {D} WHERE SerialNumber = {S} GROUP BY SerialNumber"
+        Dim charges As String = "SELECT CD.SerialNumber, CM.ChargesName, CD.Rate, CD.ChargesAmount FROM ChargesDetail AS CD INNER JOIN ChargesMaster AS CM ON CM.ChargesID = CD.ChargesID " &
+            "INNER JOIN {H} AS H ON H.SerialNumber = CD.SerialNumber AND H.VoucherID = CD.VoucherID WHERE H.SerialNumber = {S} ORDER BY CD.ChargesSerialNumber"
+        Dim payment As String = "SELECT P.SerialNumber, M.MOPName, P.Amount, P.TenderAmount, P.ReturnAmount FROM {P} AS P INNER JOIN ModeOfPayment AS M ON M.MOPID = P.MOPID " &
+            "WHERE P.SerialNumber = {S}"
+        Dim product As String = "SELECT P.* FROM ProductDetail AS P WHERE P.ProductID IN ", docProduct As String = product & ofDoc("ProductID", "{D}")
+        Dim customer As String = "SELECT C.* FROM CustomerDetail AS C WHERE C.CustomerID IN ", docCustomer As String = customer & ofDoc("CustomerID", "{H}")
+        Dim account As String = "SELECT A.* FROM AccountWithAdd AS A WHERE A.AccountID IN "
+        Dim docAccount As String = account & "(SELECT AccountID FROM CustomerDetail WHERE CustomerID IN " & ofDoc("CustomerID", "{H}") & ")"
+        Dim label As String = "SELECT C.*, P.PrintName, P.UPCEAN, P.UserDefinedCode FROM ProductChildDetail AS C LEFT JOIN ProductMaster AS P ON P.ProductID = C.ProductID WHERE C.ProductChildID IN "
+        ' A voucher's cost centre and bill-wise reference rows, under the header's accounts (and ToBy).
+        Dim costCentres As String = "SELECT C.SerialNumber, C.AccountID, C.ToBy, CC.CostCenterName, C.DebitAmount, C.CreditAmount FROM TransactionChild AS C " &
+            "LEFT JOIN CostCenterMaster AS CC ON CC.CostCenterID = C.CostCenterID WHERE C.SerialNumber = {S}"
+        Dim references As String = "SELECT SerialNumber, AccountID, ToBy, RefName, RefDate, DebitAmount, CreditAmount FROM RefMaster WHERE SerialNumber = {S}"
+        Dim sets As String()
+        Select Case CInt(strTag)
+            Case 10
+                ' header (with the bill's own totals), company, tax, container detail and summary,
+                ' charges, gift vouchers (prepaid card payments), payments, product and customer
+                ' fields, packages, employees (sales person per line), credit note (returned lines).
+                sets = {"SELECT H.SerialNumber, H.VoucherID, H.VchIDPrefix, H.VchNumber, H.VoucherDate, H.CustomerID, H.TableName, H.QtyTotal, H.TaxTotal, H.SubTotal, " &
+                        "H.RoundOffAmt, H.BillAmount, H.IsPrinted AS ReprintOPT, U.UserName, D.SrlNo, D.ProductID, ISNULL(D.ProductChildID, '') AS ProductChildID, " &
+                        "P.ProductName, P.PrintName, D.Quantity, D.SaleRate, D.DiscountFinal, D.TaxRate, D.TaxAmount, D.FinalSaleAmount, D.Remarks" & fromLines &
+                        "LEFT JOIN UserMaster AS U ON U.UserID = H.UserID" & byLine,
+                    company, tax, containers, summary, charges,
+                    "SELECT P.SerialNumber, P.CardSerial, M.MOPName, P.Amount FROM SalePayment AS P INNER JOIN ModeOfPayment AS M ON M.MOPID = P.MOPID " &
+                        "WHERE P.SerialNumber = {S} AND P.CardSerial <> 0", payment, docProduct, docCustomer, "SELECT SerialNumber, Packages FROM SaleHeader WHERE SerialNumber = {S}",
+                    "SELECT D.SerialNumber, ISNULL(D.ProductChildID, '') AS ProductChildID, SP.SalesPersonName, SP.SalesPersonInitial FROM SaleDetail AS D " &
+                        "INNER JOIN SalesPersonMaster AS SP ON SP.SalesPersonID = D.SalesPersonID WHERE D.SerialNumber = {S}",
+                    "SELECT SerialNumber, -SUM(FinalSaleAmount) AS Amount FROM SaleDetail WHERE SerialNumber = {S} AND Quantity < 0 GROUP BY SerialNumber"}
+            Case 11 ' gift invoice
+                sets = {lines, company, tax, containers, summary, charges, payment, docProduct, docCustomer}
+            Case 1, 9, 45, 46 ' proforma, invoice and bill, tax invoice, bill of supply
+                sets = {lines, company, tax, containers, summary, charges, docProduct, docAccount}
+            Case 7, 89 ' prepared invoice
+                sets = {lines, company, tax, charges, docProduct, docAccount}
+            Case 30, 32, 35, 77 ' quantity certificate, sale forms 15CB and 15H, photo certificate
+                sets = {lines, docProduct}
+            Case 81 ' gate pass
+                sets = {lines}
+            Case 43, 44 ' credit and debit notes
+                h = "SaleReturnHeader" : d = "SaleReturnDetail"
+                sets = {lines, company, tax, containers, summary, charges, docProduct, docCustomer}
+            Case 73 ' POS credit and debit note
+                h = "SaleReturnHeader" : d = "SaleReturnDetail"
+                sets = {lines, company}
+            Case 16, 87, 88 ' order invoice: the order's lines are also its OrderChild rows
+                h = "SaleOrderHeader" : d = "SaleOrderDetail" : p = "SaleOrderPayment"
+                sets = {lines, company, tax, charges, lines, payment, docProduct, docCustomer}
+            Case 3, 18, 49 ' sale order invoice; quotations are kept as sale orders
+                h = "SaleOrderHeader" : d = "SaleOrderDetail"
+                sets = If(CInt(strTag) = 3, {lines, containers, summary, docProduct}, {lines, docProduct})
+            Case 5, 17 ' challans
+                h = "SaleChallanHeader" : d = "SaleChallanDetail"
+                sets = {lines, containers, summary, docProduct}
+            Case 31, 34 ' production sheet, store issue
+                h = "StockJournalHeader" : d = "StockJournalDetail"
+                sets = {"SELECT H.*, D.SrlNo, D.JournalType, D.ProductID, ISNULL(D.ProductChildID, '') AS ProductChildID, P.ProductName, P.PrintName, D.Quantity" & fromLines & byLine, docProduct}
+            Case 29 ' stock transfer
+                h = "StockTransferHeader" : d = "StockTransferDetail"
+                sets = {"SELECT H.SerialNumber, H.VchIDPrefix, H.VchNumber, H.VoucherDate, LF.LocationName AS FromLocation, LT.LocationName AS ToLocation, H.Narration, " &
+                        "D.SrlNo, D.ProductID, ISNULL(D.ProductChildID, '') AS ProductChildID, P.ProductName, D.Quantity" & fromLines &
+                        "LEFT JOIN LocationMaster AS LF ON LF.LocationID = H.FromLocationID LEFT JOIN LocationMaster AS LT ON LT.LocationID = H.ToLocationID" & byLine}
+            Case 12, 13, 14, 15, 24, 25, 27, 76 ' debit, credit, contra, journal, payment, receipt and on-account vouchers: one header row per account and ToBy
+                sets = {"SELECT M.SerialNumber, M.VoucherID, V.VoucherName, M.VchIDPrefix, M.VchNumber, M.VoucherDate, M.Narration, U.UserName, C.AccountID, A.AccountName, " &
+                        "C.ToBy, C.DebitAmount, C.CreditAmount FROM TransactionMaster AS M INNER JOIN (SELECT SerialNumber, AccountID, ToBy, SUM(DebitAmount) AS DebitAmount, " &
+                        "SUM(CreditAmount) AS CreditAmount FROM TransactionChild GROUP BY SerialNumber, AccountID, ToBy) AS C ON C.SerialNumber = M.SerialNumber " &
+                        "LEFT JOIN AccountMaster AS A ON A.AccountID = C.AccountID LEFT JOIN VoucherMaster AS V ON V.VoucherID = M.VoucherID " &
+                        "LEFT JOIN UserMaster AS U ON U.UserID = M.UserID WHERE M.SerialNumber = {S} ORDER BY C.ToBy, A.AccountName", costCentres, references}
+            Case 50, 51 ' purchase order and bill, with the supplier's account postings
+                h = If(CInt(strTag) = 50, "PurchaseOrderHeader", "PurchaseHeader") : d = If(CInt(strTag) = 50, "PurchaseOrderDetail", "PurchaseDetail")
+                sets = {"SELECT H.SerialNumber, H.VchIDPrefix, H.VchNumber, H.VoucherDate, H.SupplierRef, H.AccountID, A.AccountName, H.BillAmount, D.SrlNo, D.ProductID, " &
+                        "P.ProductName, D.Quantity, D.PurchaseCost" & fromLines & "LEFT JOIN AccountMaster AS A ON A.AccountID = H.AccountID" & byLine, costCentres, references}
+            Case 19, 23, 26, 38, 39, 42 ' container labels
+                sets = {label & "({I})"}
+            Case 33 ' labels of a sale bill's containers
+                sets = {label & ofDoc("ProductChildID", "{D}")}
+            Case 20 ' product labels
+                sets = {product & "({I})"}
+            Case 28 ' customer cards
+                sets = {customer & "({I})"}
+            Case 54 ' ledger labels
+                sets = {account & "({I})"}
+            Case 75 ' reservation labels, with the current location
+                sets = {"SELECT R.ReservationID, R.RoomID, M.PrintName AS RoomName FROM RoomReservationDetail AS R LEFT JOIN RoomMaster AS M ON M.RoomID = R.RoomID " &
+                        "WHERE R.ReservationID IN ({I})", "SELECT L.* FROM LocationDetail AS L WHERE L.LocationID = " & MLCurrentLocation}
+            Case Else
+                Throw New NotSupportedException("No preview query for report " & strTag)
+        End Select
+        ' The IDs go in last, so no text of theirs is read as a placeholder.
+        Return String.Join("; ", sets).Replace("{H}", h).Replace("{D}", d).Replace("{P}", p).Replace("{S}", s).Replace("{I}", ids) & "; SELECT '" &
+            Replace(strSessionID, "'", "''") & "' AS SessionID, '" & Replace(StationName, "'", "''") & "' AS StationName, '" &
+            Replace(MainDateDisplayFormat, "'", "''") & "' AS DateFormat, '" & Replace(MainTimeDisplayFormat, "'", "''") & "' AS TimeFormat"
     End Function
 End Class

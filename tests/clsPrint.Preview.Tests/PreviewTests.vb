@@ -16,7 +16,8 @@ Public Class PreviewTests
 
     ''' <summary>Runs ShowPreview for the report while a timer closes every window it opens; returns those windows.</summary>
     Private Function Preview(report As Integer, Optional attachment As EmailAttachmentType = EmailAttachmentType.None, Optional fastPrint As Boolean = False,
-                             Optional directPrint As Boolean = False, Optional design As String = "") As List(Of Form)
+                             Optional directPrint As Boolean = False, Optional design As String = "", Optional serial As String = Bill,
+                             Optional layout As String = "POSInvoice.repx", Optional ids As String = "") As List(Of Form)
         Dim opened As New List(Of Form)
         Dim printer As New Printing ' made on the thread that shows its windows
         Using closer As New Timer With {.Interval = 300}
@@ -29,7 +30,7 @@ Public Class PreviewTests
                                         Next
                                     End Sub
             closer.Start()
-            printer.ShowPreview(report & "~" & Bill & "~POSInvoice.repx~" & design & "~", conString, "POS1", "dd/MM/yyyy", "HH:mm", "", "", 2, 3, 2, 2, "", "", "", 1, "1",
+            printer.ShowPreview(report & "~" & serial & "~" & layout & "~" & design & "~" & ids & "~", conString, "POS1", "dd/MM/yyyy", "HH:mm", "", "", 2, 3, 2, 2, "", "", "", 1, "1",
                                 False, attachment, fastPrint, directPrint)
         End Using
         Return opened
@@ -77,6 +78,40 @@ Public Class PreviewTests
         Dim designer = Preview(10, design:="Design").OfType(Of DevExpress.XtraReports.UserDesigner.XRDesignFormEx).Single()
         Assert.EndsWith("POSInvoice.repx", designer.DesignPanel.FileName)
         Assert.Contains("Veg Sandwich", Lines(CType(designer.Report.DataSource, DataSet).Tables(0)))
+    End Sub
+
+    ''' <summary>The CSV e-mail attachment of a report printed through the plain layout (its first result set).</summary>
+    Private Function Csv(report As Integer, serial As String, Optional ids As String = "") As String()
+        Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(GetType(Printing).Assembly.Location), "TempList"))
+        Assert.Empty(Preview(report, EmailAttachmentType.CSV, serial:=serial, layout:="Standard.repx", ids:=ids))
+        Return File.ReadAllLines(Printing.AttachmentFilePath)
+    End Function
+
+    <Fact>
+    Public Sub ReceiptVoucherAttachmentHoldsOneLinePerAccount()
+        clsDataAccess.ExecuteNonQuery(conString,
+            "DELETE FROM TransactionMaster WHERE SerialNumber = 9002.0001; DELETE FROM TransactionChild WHERE SerialNumber = 9002.0001; " &
+            "DELETE FROM RefMaster WHERE SerialNumber = 9002.0001; DELETE FROM AccountMaster WHERE AccountID IN (9101, 9102); " &
+            "INSERT INTO TransactionMaster (SerialNumber, VoucherID, VchNumber, UserID) VALUES (9002.0001, 25, 9002, 1); " &
+            "INSERT INTO TransactionChild (SerialNumber, AccountID, CostCenterID, ToBy, DebitAmount, CreditAmount) VALUES " &
+            "(9002.0001, 9101, 1, 1, 75, 0), (9002.0001, 9102, 1, 2, 0, 50), (9002.0001, 9102, 2, 2, 0, 25); " &
+            "INSERT INTO RefMaster (SerialNumber, AccountID, RefName, ToBy, CreditAmount) VALUES (9002.0001, 9102, 'B/9001', 2, 75); " &
+            "INSERT INTO AccountMaster (AccountID, AccountName) VALUES (9101, 'Cash'), (9102, 'Meera Traders')")
+        Dim lines = Csv(25, "9002.0001")
+        Assert.Equal(3, lines.Length) ' the column names, then the two accounts: cost centre splits add up
+        Assert.Contains(lines, Function(l) l.Contains("Cash") AndAlso l.Contains("75.000"))
+        Assert.Contains(lines, Function(l) l.Contains("Meera Traders") AndAlso l.Contains("0.000,75.000"))
+    End Sub
+
+    <Fact>
+    Public Sub CustomerCardsComeFromTheListedIDs()
+        clsDataAccess.ExecuteNonQuery(conString, "DELETE FROM CustomerDetail WHERE CustomerID IN ('PVC1', 'PV''C2', 'PVC3'); " &
+            "INSERT INTO CustomerDetail (CustomerID, CustomerName) VALUES ('PVC1', 'Anil Rao'), ('PV''C2', 'Sara Dsouza'), ('PVC3', 'Not Listed')")
+        ' the list as ShowPreview quotes reservation IDs, one ID holding a quote
+        Dim lines = Csv(28, "0", "'PVC1', 'PV'C2'")
+        Assert.Equal(3, lines.Length)
+        Assert.Contains(lines, Function(l) l.Contains("Anil Rao"))
+        Assert.Contains(lines, Function(l) l.Contains("Sara Dsouza"))
     End Sub
 
     Private Function IsPrinted() As Integer

@@ -263,7 +263,7 @@ CREATE TABLE SalePayment (
 )
 GO
 
--- Sale returns. Jobs 6, 12: Printing.17/24/29.vb
+-- Sale returns. Jobs 6, 12, 17: Printing.17/24/29.vb, GetPreviewQuery
 CREATE TABLE SaleReturnHeader (
     SerialNumber numeric(18,4) NOT NULL,
     VoucherID int,
@@ -298,6 +298,7 @@ CREATE TABLE SaleReturnDetail (
     DiscountFinal numeric(18,3),
     IncludeInRate bit,
     TaxID int,
+    TaxRate numeric(18,3),
     TaxAmount numeric(18,3),
     TaxID1 int,
     TaxID2 int,
@@ -326,7 +327,7 @@ CREATE TABLE SaleReturnPayment (
 )
 GO
 
--- Sale orders. Jobs 4, 10, 12: PrintingQuery, Printing.17/18/29.vb
+-- Sale orders. Jobs 4, 10, 12, 17: PrintingQuery, Printing.17/18/29.vb, GetPreviewQuery
 CREATE TABLE SaleOrderHeader (
     SerialNumber numeric(18,4) NOT NULL,
     VoucherID int,
@@ -351,7 +352,12 @@ CREATE TABLE SaleOrderDetail (
     SerialNumber numeric(18,4) NOT NULL,
     SrlNo int,
     ProductID nvarchar(20),
+    ProductChildID nvarchar(40),
     Quantity numeric(18,3),
+    SaleRate numeric(18,3),
+    TaxID int,
+    TaxRate numeric(18,3),
+    TaxAmount numeric(18,3),
     FinalSaleAmount numeric(18,3),
     DiscountFinal numeric(18,3)
 )
@@ -363,6 +369,32 @@ CREATE TABLE SaleOrderPayment (
     Amount numeric(18,3),
     TenderAmount numeric(18,3),
     ReturnAmount numeric(18,3)
+)
+GO
+
+-- Delivery challans. Job 17: GetPreviewQuery
+CREATE TABLE SaleChallanHeader (
+    SerialNumber numeric(18,4) NOT NULL,
+    VoucherID int,
+    VoucherDate datetime,
+    VchIDPrefix nvarchar(20),
+    VchNumber int,
+    LocationID int,
+    UserID int,
+    CustomerID nvarchar(20),
+    BillAmount numeric(18,3)
+)
+GO
+
+CREATE TABLE SaleChallanDetail (
+    SerialNumber numeric(18,4) NOT NULL,
+    SrlNo int,
+    ProductID nvarchar(20),
+    ProductChildID nvarchar(40),
+    Quantity numeric(18,3),
+    SaleRate numeric(18,3),
+    DiscountFinal numeric(18,3),
+    FinalSaleAmount numeric(18,3)
 )
 GO
 
