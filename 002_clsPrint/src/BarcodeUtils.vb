@@ -72,7 +72,7 @@ Public Class BarcodeUtils
         writer.Options.Width = 420
         writer.Options.Height = 110
 
-        Dim result As Bitmap = writer.Write(s)
+        Dim result As New Bitmap(writer.Write(s)) ' a copy: Mono's libgdiplus crashes rotating the bitmap as rendered
 
         ' Rotating 90 degrees after rendering turns the 420x110 image into one 110 wide and 420
         ' tall.
@@ -111,7 +111,7 @@ Public Class BarcodeUtils
         writer.Options.Width = 420
         writer.Options.Height = 110
 
-        Dim result As Bitmap = writer.Write(s)
+        Dim result As New Bitmap(writer.Write(s)) ' a copy: Mono's libgdiplus crashes rotating the bitmap as rendered
 
         result.RotateFlip(System.Drawing.RotateFlipType.Rotate90FlipNone)
 

@@ -10,8 +10,8 @@ Public Class GridPrintTests
         grid.AddItem(vbTab & "Tea" & vbTab & "Drinks" & vbTab & "2", 1)
         grid.AddItem(vbTab & "Coffee" & vbTab & "Drinks" & vbTab & "3", 2)
         grid.Rows.Count = 3
-        Dim printing As New Printing
-        printing.GridLineSelection(grid)
+        Dim pos As New Printing
+        pos.GridLineSelection(grid)
         Assert.Equal(C1.Win.C1FlexGrid.BorderStyleEnum.None, grid.Styles.Normal.Border.Style)
 
         ' The user merges column 2 in the input box, then closes the preview.
@@ -20,7 +20,7 @@ Public Class GridPrintTests
                       f.Controls.OfType(Of TextBox).Single().Text = "2"
                       f.AcceptButton.PerformClick()
                   End Sub)
-        printing.MergeColSelection(grid)
+        pos.MergeColSelection(grid)
         Dim printed As String = Nothing
         WhenShown(Function(f) f.Text = "Print preview",
                   Sub(f)
@@ -28,7 +28,7 @@ Public Class GridPrintTests
                       f.Close()
                   End Sub)
         Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(GetType(Printing).Assembly.Location), "TempList"))
-        printing.PrintSelection(grid, " Cafe Roma ")
+        pos.PrintSelection(grid, " Cafe Roma ")
 
         Assert.Equal({vbTab & "Cafe Roma", vbTab & "Item" & vbTab & "Group" & vbTab & "Qty", vbTab & "Tea" & vbTab & "Drinks" & vbTab & "2", vbTab & "Coffee" & vbTab & vbTab & "3", ""},
                      printed.Split({vbCrLf, vbLf}, StringSplitOptions.None))

@@ -53,7 +53,42 @@ Public Class HtmlReceiptTests
         Using upright As Image = Image.FromFile(code39)
             Assert.Equal(New Size(110, 420), upright.Size)
         End Using
-        ' Code 39 has no lower case letters.
-        Assert.Equal("", BarcodeUtils.GetBarcodeFile("tea", BarcodeUtils.BarcodeType.Code39))
+        ' Data outside the code's character set gives no file.
+        Assert.Equal("", BarcodeUtils.GetBarcodeFile("TEA €", BarcodeUtils.BarcodeType.Code39))
+    End Sub
+
+    <Fact>
+    Public Sub HtmlPrinterSpoolsEachSlipAsHtmlOrReturnsIt()
+        Dim opos = "INSERT INTO OPOSMaster (OPOSID, OPOSName, OPOSType, DriverType, DevicePort, PNoOfCols, NoOfColsCondense, NumberOfCopy, PNoOfLinesBeforePrint, PNoOfLinesAfterPrint, " &
+            "PCutPaperAfterPrint, OpenDrawer, PrintLogo, LDDisplayMode, LDBlinkRate, LDNoOfLine, LDNoOfCharacter, HTMLCSSStyle, StandardNormal, StandardBold, CondenseNormal, CondenseBold, " &
+            "DblWidthNormal, DblWidthBold, CenterAlign, LeftAlign, CutCommand, BuzzerCommand, CashDrawerCommand, BarcodeCommand) VALUES "
+        TestDb.Exec("DELETE FROM OPOSMaster WHERE OPOSID = 1301; DELETE FROM StationMaster WHERE StationID = 1301; " &
+            opos & "(1301, 'WebPrn', 1, 213, 0, 40, 0, 1, 0, 0, 0, 58, 0, '', 0, 2, 20, 'body{width:58mm}', '', '', '', '', '', '', '', '', '', '', '', ''); " &
+            "INSERT INTO StationMaster (StationID, StationName, BillPrinter, CashDrawer, BCPrinterID, LocalKOT) VALUES (1301, 'WebPOS', 1301, 0, 0, 0)")
+        Printing.ServerLocation = dir
+        Dim pos As New Printing
+        pos.SetVariables(TestDb.ConnectionString, "WebPOS", "<Options />", "<Options />")
+
+        Assert.True(pos.MakePrintingFile("WebPOS", Receipt, "WebPrn", 42, "B"))
+        Dim files = Directory.GetFiles(dir, "*", SearchOption.AllDirectories).Select(Function(f) f.Substring(dir.Length).Replace("\", "/")).OrderBy(Function(f) f).ToArray()
+        Assert.Equal({"FR6WebPOS/WebPrn.B42.1_doc_0.txt", "FR6WebPOS/WebPrn.B42.1_doc_1.txt"}, files)
+        Dim slip = File.ReadAllText(dir & files(0))
+        Assert.Contains("<style>body{width:58mm}</style>", slip)
+        Assert.Contains(">CAFE ROMA</span>", slip)
+
+        Dim html As String = ""
+        Assert.True(pos.MakePrintingFile("WebPOS", Receipt, "WebPrn", 43, "B", iReturnType:=WebServicePrintResultType.HTML, strReturnString:=html))
+        Assert.Equal(slip & "&&" & File.ReadAllText(dir & files(1)), html)
+        Assert.Equal(2, Directory.GetFiles(dir, "*", SearchOption.AllDirectories).Length)
+    End Sub
+
+    <Fact>
+    Public Sub PrintingToAPrinterThatIsNotInstalledFailsAtOnce()
+        Dim opos = dir & "bill.txt"
+        File.WriteAllText(opos, Receipt)
+        Dim utils As New HtmlPrintUtils
+        Assert.False(utils.ConvertAndPrint(opos, True, "NoSuchPrinter"))
+        File.WriteAllText(dir & "bill.html", utils.ConvertHtml(opos))
+        Assert.False(utils.PrintHtmlFile(dir & "bill.html", True, "NoSuchPrinter"))
     End Sub
 End Class

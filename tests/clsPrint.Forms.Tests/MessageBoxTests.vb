@@ -27,4 +27,51 @@ Public Class MessageBoxTests
         Assert.Equal({gray, gray, gray, gray}, {page.GetPixel(0, 100).ToArgb(), page.GetPixel(page.Width - 1, 100).ToArgb(),
                                                 page.GetPixel(200, 0).ToArgb(), page.GetPixel(200, page.Height - 1).ToArgb()})
     End Sub
+
+    <Fact>
+    Public Sub CheckConnectionShowsTheRetryDialogUntilTheServerIsBack()
+        ' A SQL Server stand-in of its own, on a free port, so stopping it disturbs nothing else.
+        Dim bin = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/SqlServer/bin/Debug/net48"))
+        Dim copy = Path.Combine(Path.GetTempPath(), "sqlserver" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(copy)
+        For Each f In Directory.GetFiles(bin)
+            File.Copy(f, Path.Combine(copy, Path.GetFileName(f)))
+        Next
+        Dim free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        free.Start()
+        Dim port = CType(free.LocalEndpoint, Net.IPEndPoint).Port
+        free.Stop()
+        Dim config = Path.Combine(copy, "SqlServer.exe.config")
+        File.WriteAllText(config, Regex.Replace(File.ReadAllText(config), "key=""Port"" value=""\d+""", "key=""Port"" value=""" & port & """"))
+        Dim con As New SqlClient.SqlConnectionStringBuilder(TestDb.ConnectionString) With {.DataSource = "127.0.0.1," & port, .ConnectTimeout = 2}
+        Dim server As Process = Nothing
+        Dim shown As New List(Of frmMessageBox)
+        Dim texts As New List(Of String)
+        Dim waiting As Timer = Nothing
+        ' Retry while the server is stopped brings the dialog back. At the second dialog the server is started; from then on
+        ' Retry is pressed a second after each dialog shows (a failed connection keeps failing for a few seconds).
+        Dim answer As Action(Of Form) =
+            Sub(f)
+                shown.Add(f)
+                texts.Add(f.Controls("lblMessage").Text)
+                If shown.Count = 2 Then
+                    server = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(copy, "SqlServer.exe") & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                    server.StandardOutput.ReadLine() ' "listening on ..."
+                End If
+                If shown.Count >= 2 Then Threading.Thread.Sleep(1000)
+                waiting = WhenShown(Function(g) TypeOf g Is frmMessageBox AndAlso g.Text <> "" AndAlso Not shown.Contains(g), answer)
+                CType(f.Controls("cmdButton1"), Button).PerformClick()
+            End Sub
+        waiting = WhenShown(Function(g) TypeOf g Is frmMessageBox AndAlso g.Text <> "", answer)
+        Try
+            CheckConnection(con.ConnectionString)
+            Assert.InRange(shown.Count, 2, 12)
+            Assert.All(texts, Sub(t) Assert.Equal("Unable to Connect with Database Server at this moment", t))
+            Assert.True(CheckDatabaseConnection(con.ConnectionString))
+        Finally
+            waiting.Dispose()
+            If server IsNot Nothing Then server.Kill()
+            Directory.Delete(copy, True)
+        End Try
+    End Sub
 End Class
