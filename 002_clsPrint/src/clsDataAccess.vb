@@ -62,13 +62,13 @@ Public Class clsDataAccess
 
                     If ex.Message.Contains("A transport-level error has occurred when sending the request to the server") = True Or ex.Message.Contains("A transport-level error has occurred when receiving results from the server") = True Then
 
-                        CheckConnection(iCheckNoOfTimes)
+                        CheckConnection(sConnString)
                         iCheckNoOfTimes = iCheckNoOfTimes + 1
                         Continue Do
 
                     ElseIf ex.Message.Contains("An error has occurred while establishing a connection to the server") = True Or ex.Message.Contains(".NET Framework runtime has been stopped") = True Or ex.Message.Contains("while establishing a connection to SQL Server") = True Then
 
-                        CheckConnection(iCheckNoOfTimes)
+                        CheckConnection(sConnString)
                         iCheckNoOfTimes = iCheckNoOfTimes + 1
                         Continue Do
 
@@ -178,26 +178,26 @@ Public Class clsDataAccess
 
                     If ex.Message.Contains("A transport-level error has occurred when sending the request to the server") = True Or ex.Message.Contains("A transport-level error has occurred when receiving results from the server") = True Then
 
-                        CheckConnection(iCheckNoOfTimes)
+                        CheckConnection(sConnString)
                         iCheckNoOfTimes = iCheckNoOfTimes + 1
                         Continue Do
 
 
                     ElseIf ex.Message.Contains("An error has occurred while establishing a connection to the server") = True Or ex.Message.Contains(".NET Framework runtime has been stopped") = True Or ex.Message.Contains("while establishing a connection to SQL Server") = True Then
-                        CheckConnection(iCheckNoOfTimes)
+                        CheckConnection(sConnString)
                         iCheckNoOfTimes = iCheckNoOfTimes + 1
                         Continue Do
 
                     ElseIf ex.Message.Contains("Cannot open database") = True And ex.Message.Contains("requested by the login. The login failed") = True Then
 
-                        CheckConnection(iCheckNoOfTimes)
+                        CheckConnection(sConnString)
                         iCheckNoOfTimes = iCheckNoOfTimes + 1
                         Continue Do
                     ElseIf ex.Message.Contains("SQL Server service has been paused") = True Or ex.Message.Contains("A severe error occurred on the current Command") = True Then
 
                         'Server Paused for maintenance/back-up activity
                         'The current command has been terminated. The results, if any, should be discarded.A severe error occurred on the current Command.The results, if any, should be discarded.
-                        CheckConnection(iCheckNoOfTimes)
+                        CheckConnection(sConnString)
                         iCheckNoOfTimes = iCheckNoOfTimes + 1
                         Continue Do
 
