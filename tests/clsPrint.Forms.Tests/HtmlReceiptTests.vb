@@ -1,5 +1,6 @@
 ''' <summary>HTML receipts from OPOS-coded text, and their barcode images.</summary>
 Public Class HtmlReceiptTests
+    Implements IDisposable
     Private Shared ReadOnly Esc As String = ChrW(27)
     Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "html" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
 
@@ -15,6 +16,10 @@ Public Class HtmlReceiptTests
 
     Public Sub New()
         Directory.CreateDirectory(dir)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(dir, True)
     End Sub
 
     Private Shared Function Decode(png As Byte()) As String
