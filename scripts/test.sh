@@ -4,6 +4,8 @@
 set -uo pipefail
 cd "$(dirname "$0")/.."
 bash scripts/install.sh || exit 1
+# One X server for every test project (Windows Forms needs a display).
+[ -n "${DISPLAY:-}" ] || exec xvfb-run -a bash scripts/test.sh "$@"
 if [ -f scripts/services.sh ]; then
   trap 'bash scripts/services.sh stop' EXIT
   bash scripts/services.sh start || exit 1
@@ -14,7 +16,7 @@ dotnet build PosBackOffice.slnx -nologo || status=1
 log=$(mktemp)
 passed=0; failed=0
 for proj in tests/*/*.??proj; do
-  xvfb-run -a dotnet test "$proj" -nologo 2>&1 | tee "$log"
+  dotnet test "$proj" -nologo 2>&1 | tee "$log"
   rc=${PIPESTATUS[0]}
   counts=$(sed -nE 's/.*Failed: +([0-9]+), Passed: +([0-9]+),.*/\1 \2/p' "$log" | tail -1)
   if [ -n "$counts" ]; then
