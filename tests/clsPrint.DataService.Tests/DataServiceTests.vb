@@ -68,18 +68,11 @@ Public Class DataServiceTests
         Dim spool = Path.Combine(Path.GetTempPath(), "dataservice" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
         Printing.ServerLocation = spool
         Printing.DirectServicePath = Service
-        Dim shown As New List(Of String), printer As New Printing
-        Using closer As New Timer With {.Interval = 200}
-            AddHandler closer.Tick, Sub()
-                                        For Each f In Application.OpenForms.Cast(Of Form).ToList()
-                                            shown.Add(CStr(f.Tag)) : f.Close()
-                                        Next
-                                    End Sub
-            closer.Start()
-            printer.SetVariables(con, "DS1", "", "")
-            printer.StockReportPOSPrint(con, "DS1", 951, "dd/MM/yyyy", "HH:mm")
-        End Using
-        Assert.Empty(shown)
+        Dim printer As New Printing
+        Assert.Empty(FormsShownBy(Sub()
+                                      printer.SetVariables(con, "DS1", "", "")
+                                      printer.StockReportPOSPrint(con, "DS1", 951, "dd/MM/yyyy", "HH:mm")
+                                  End Sub).Select(Function(f) CStr(f.Tag)))
         Dim text = File.ReadAllText(spool & "FR6DS1\DsPrinter.STK10.1.txt")
         Directory.Delete(spool, True)
         For Each line In {"Harbour Stores", "Stock Report", "Rope +12 +30\.00", "Net +3 +120\.00", "Total Stock +15 +150\.00"}

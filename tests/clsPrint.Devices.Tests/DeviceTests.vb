@@ -29,21 +29,6 @@ Public Class DeviceTests
         Directory.Delete(folder, True)
     End Sub
 
-    ''' <summary>Runs a job, closing each dialog it shows; gives the dialogs' texts.</summary>
-    Private Function Run(job As Action) As List(Of String)
-        Dim shown As New List(Of String)
-        Using t As New Timer With {.Interval = 200}
-            AddHandler t.Tick, Sub()
-                                   For Each f In Application.OpenForms.Cast(Of Form).ToList()
-                                       shown.Add(String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text))) : f.Close()
-                                   Next
-                               End Sub
-            t.Start()
-            job()
-        End Using
-        Return shown
-    End Function
-
     ''' <summary>The devices' log without its time stamps.</summary>
     Private Function Logged() As String()
         If Not File.Exists(folder & "PosDevices.log") Then Return {}
@@ -85,7 +70,7 @@ Public Class DeviceTests
             " INSERT INTO LocationMaster (LocationID, CompanyName) VALUES (161, 'Drawer Stores'); INSERT INTO UserMaster (UserID, UserName) VALUES (161, 'till')")
         Dim slip = folder & "FR6DEV1/Slip161.Pre1601.1.txt"
         ' OpenDrawer 653 (before print): the drawer is kicked through the device, then the slip is spooled.
-        Assert.Empty(Run(Sub() p.PrintPrepaidTransaction(1601.0161, 0, con, "DEV1", "", "", "dd/MM/yyyy", 161)))
+        Assert.Empty(FormsShownBy(Sub() p.PrintPrepaidTransaction(1601.0161, 0, con, "DEV1", "", "", "dd/MM/yyyy", 161)))
         Assert.Equal(Kicked("Till161"), Logged())
         Assert.Contains("Mr. Ravi Nair", File.ReadAllText(slip))
         ' OpenDrawer 654 (after print): no device call; the printer's drawer command ends the slip.
@@ -93,7 +78,7 @@ Public Class DeviceTests
         TestDb.Exec("UPDATE OPOSMaster SET OpenDrawer = 654 WHERE OPOSID = 161")
         Dim after As New Printing
         after.SetVariables(con, "DEV1", "", "", True)
-        Assert.Empty(Run(Sub() after.PrintPrepaidTransaction(1601.0161, 0, con, "DEV1", "", "", "dd/MM/yyyy", 161)))
+        Assert.Empty(FormsShownBy(Sub() after.PrintPrepaidTransaction(1601.0161, 0, con, "DEV1", "", "", "dd/MM/yyyy", 161)))
         Assert.Empty(Logged())
         Assert.EndsWith(Chr(27) & "p07y", File.ReadAllText(slip).TrimEnd())
     End Sub
@@ -101,21 +86,21 @@ Public Class DeviceTests
     <Fact>
     Public Sub LoadPoleDisplayClearsTheDisplay()
         p.LD_HashTable(Printing.LDKey.iCDBlinkRate) = 250
-        Assert.Single(Run(Sub() p.LoadPoleDisplay()))
+        Assert.Single(FormsShownBy(Sub() p.LoadPoleDisplay()))
         Assert.Equal({"Open", "Claim 100", "DeviceEnabled True", "BlinkRate 250", "ClearText"}.Select(Function(s) "LineDisplay BCD: " & s), Logged())
     End Sub
 
     <Fact>
     Public Sub UnknownDevicesAreNotOpened()
         ' DEV2's drawer Ghost163 is not among the devices: GetDevice gives Nothing and the jobs end quietly.
-        Assert.Empty(Run(Sub()
+        Assert.Empty(FormsShownBy(Sub()
                              p.OpenCashDrawer(con, "DEV2", True)
                              p.OpenTestCashDrawer("DEV2", "Ghost163")
                              p.CloseCashDrawer()
                          End Sub))
         ' Without the display, LoadPoleDisplay fails on the missing device.
         File.WriteAllLines(folder & "PosDevices.config", {"CashDrawer,Till161"})
-        Assert.ThrowsAny(Of Exception)(Sub() Run(Sub() p.LoadPoleDisplay()))
+        Assert.ThrowsAny(Of Exception)(Sub() FormsShownBy(Sub() p.LoadPoleDisplay()))
         Assert.Empty(Logged())
     End Sub
 End Class

@@ -18,26 +18,9 @@ Public Class PreviewTests
     Private Function Preview(report As Integer, Optional attachment As EmailAttachmentType = EmailAttachmentType.None, Optional fastPrint As Boolean = False,
                              Optional directPrint As Boolean = False, Optional design As String = "", Optional serial As String = Bill,
                              Optional layout As String = "POSInvoice.repx", Optional ids As String = "") As List(Of Form)
-        Dim opened As New List(Of Form)
         Dim printer As New Printing ' made on the thread that shows its windows
-        Using closer As New Timer With {.Interval = 300}
-            AddHandler closer.Tick, Sub()
-                                        For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible).ToList()
-                                            opened.Add(f)
-                                            ' the message box closes only through its buttons
-                                            Dim button = Buttons(f).FirstOrDefault(Function(b) b.Visible)
-                                            If TypeOf f Is frmMessageBox AndAlso button IsNot Nothing Then button.PerformClick() Else f.Close()
-                                        Next
-                                    End Sub
-            closer.Start()
-            printer.ShowPreview(report & "~" & serial & "~" & layout & "~" & design & "~" & ids & "~", conString, "POS1", "dd/MM/yyyy", "HH:mm", "", "", 2, 3, 2, 2, "", "", "", 1, "1",
-                                False, attachment, fastPrint, directPrint)
-        End Using
-        Return opened
-    End Function
-
-    Private Shared Function Buttons(parent As Control) As IEnumerable(Of Button)
-        Return parent.Controls.OfType(Of Button).Concat(parent.Controls.Cast(Of Control).SelectMany(Function(c) Buttons(c)))
+        Return FormsShownBy(Sub() printer.ShowPreview(report & "~" & serial & "~" & layout & "~" & design & "~" & ids & "~", conString, "POS1", "dd/MM/yyyy", "HH:mm", "", "", 2, 3, 2, 2, "", "", "", 1, "1",
+                                                      False, attachment, fastPrint, directPrint), 300)
     End Function
 
     Private Function Lines(table As DataTable) As String

@@ -48,17 +48,7 @@ Public Class ReportTests
 
     ''' <summary>Runs a report, closing (and failing on) any message box it shows; takes its spool file as the spooler does.</summary>
     Private Function Spooled(name As String, job As Action) As String
-        Dim shown As New List(Of String)
-        Using closer As New Timer With {.Interval = 200}
-            AddHandler closer.Tick, Sub()
-                                        For Each f In Application.OpenForms.Cast(Of Form).ToList()
-                                            shown.Add(CStr(f.Tag)) : f.Close()
-                                        Next
-                                    End Sub
-            closer.Start()
-            job()
-        End Using
-        Assert.Empty(shown)
+        Assert.Empty(FormsShownBy(job).Select(Function(f) CStr(f.Tag)))
         Dim file = spool & "FR6" & Station & "\RptPrinter." & name & ".1.txt"
         Dim text = IO.File.ReadAllText(file)
         IO.Directory.Delete(spool, True)

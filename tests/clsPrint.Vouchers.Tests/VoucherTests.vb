@@ -50,19 +50,7 @@ Public Class VoucherTests
 
     ''' <summary>Runs a print job, closing any message box it shows; a shown message fails the test with its text.</summary>
     Private Sub Run(job As Action)
-        Dim messages As New List(Of String)
-        Using t As New Timer With {.Interval = 200}
-            AddHandler t.Tick, Sub()
-                                   ' Shown ends by setting the Text; the first button is OK.
-                                   For Each f In Application.OpenForms.OfType(Of frmMessageBox).Where(Function(x) x.Text <> "").ToList()
-                                       messages.Add(CStr(f.Tag))
-                                       CType(f.Controls("cmdButton1"), Button).PerformClick()
-                                   Next
-                               End Sub
-            t.Start()
-            job()
-        End Using
-        Assert.Empty(messages)
+        Assert.Empty(FormsShownBy(job).Select(Function(f) CStr(f.Tag)))
     End Sub
 
     ''' <summary>The spooled text of one print case, e.g. "RV6105", with each run of white space as one space.</summary>
