@@ -859,6 +859,10 @@ Public Class clsXmlUtility
                 xEle.Add(New XAttribute("EndDate", listColumnNameValue(i).EndDate))
 
             End If
+            If listColumnNameValue(i).Prefix <> "" Or listColumnNameValue(i).Suffix <> "" Then
+                xEle.Add(New XAttribute("Prefix", listColumnNameValue(i).Prefix))
+                xEle.Add(New XAttribute("Suffix", listColumnNameValue(i).Suffix))
+            End If
             xElementNodeInsert.Add(xEle)
 
         Next

@@ -18,9 +18,9 @@ Namespace DevExpress.XtraPrinting
 
         Public Event DocumentChanged As EventHandler
 
+        ''' <summary>A new table for each document: a view bound to the old one is rebound on DocumentChanged.</summary>
         Friend Sub SetDocument(rows As DataTable)
-            Document.Reset()
-            Document.Merge(rows)
+            _Document = rows.Copy()
             RaiseEvent DocumentChanged(Me, EventArgs.Empty)
         End Sub
     End Class

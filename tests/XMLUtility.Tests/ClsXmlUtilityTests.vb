@@ -51,10 +51,10 @@ Public Class ClsXmlUtilityTests
     End Sub
 
     <Fact>
-    Public Sub InsertDataIntoXMLNodeAddsColumnsToTheGivenNode()
+    Public Sub InsertDataIntoXMLNodeAddsColumnsWithTheirPrefixAndSuffix()
         Dim node As New XElement("Insert")
         clsXmlUtility.InsertDataIntoXMLNode(node, Cols(New ColumnNameValue("Amt", "5"), New ColumnNameValue("MemoID", "m", True, "A", "B")))
-        Assert.Equal(<Insert><amt>5</amt><memoid FKey="Y">m</memoid></Insert>.ToString(), node.ToString())
+        Assert.Equal(<Insert><amt>5</amt><memoid FKey="Y" Prefix="A" Suffix="B">m</memoid></Insert>.ToString(), node.ToString())
     End Sub
 
     <Fact>

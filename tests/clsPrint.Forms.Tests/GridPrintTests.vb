@@ -27,7 +27,6 @@ Public Class GridPrintTests
                       printed = grid.PrintedText
                       f.Close()
                   End Sub)
-        Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(GetType(Printing).Assembly.Location), "TempList"))
         pos.PrintSelection(grid, " Cafe Roma ")
 
         Assert.Equal({vbTab & "Cafe Roma", vbTab & "Item" & vbTab & "Group" & vbTab & "Qty", vbTab & "Tea" & vbTab & "Drinks" & vbTab & "2", vbTab & "Coffee" & vbTab & vbTab & "3", ""},

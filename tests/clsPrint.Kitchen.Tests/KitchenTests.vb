@@ -46,9 +46,9 @@ Public Class KitchenTests
             "INSERT INTO SaleHeader (SerialNumber, VoucherID, VoucherDate, VchIDPrefix, VchIDYMD, VchNumber, CreateLocationID, LocationID, StationID, UserID, CustomerID, HDSerial, DeliveryType, " &
             "TableName, TagOfTable, NoOfPax, ServiceModeID, IsPrinted, Packages, CityID, StreetID, LocalityID) VALUES (" & Bill & ", 1, '2024-05-01 12:30', '', '', 9101, 1, 1, 1, 71, 'K71', 0, 0, 'T5', '', 2, 0, 0, 3, 0, 0, 0); " &
             "INSERT INTO SaleDetail (SerialNumber, SrlNo, SaleType, ProductID, ModifierProductID, Quantity, SaleRate, FinalSaleAmount, Remarks, MenuID, PrinterID, StationID, UserID, " &
-            "SalesPersonID, SeatID, OrderNumber, KOTNumber, CancellationReasonID, IsPrinted, SchemeID, TaxID) VALUES " &
-            "(" & Bill & ", 1, 4, 'KP1', 'KP1', 2, 180, 360, '', 71, 72, 72, 71, 0, 0, 1, 77.0001, 0, 0, 0, 0), (" & Bill & ", 2, 5, 'KM1', 'KP1', 1, 0, 0, '', 71, 72, 72, 71, 0, 0, 1, 77.0001, 0, 0, 0, 0), " &
-            "(" & Bill & ", 3, 4, 'KP2', 'KP2', 3, 40, 120, 'well done', 71, 72, 72, 71, 0, 0, 1, 77.0001, 0, 0, 0, 0), (" & Bill & ", 4, 4, 'KD1', 'KD1', 4, 30, 120, '', 71, 73, 72, 71, 0, 0, 1, 78.0001, 0, 0, 0, 0); " &
+            "SalesPersonID, SeatID, OrderNumber, KOTNumber, CancellationReasonID, IsPrinted, SchemeID, TaxID, UserStationID) VALUES " &
+            "(" & Bill & ", 1, 4, 'KP1', 'KP1', 2, 180, 360, '', 71, 72, 72, 71, 0, 0, 1, 77.0001, 0, 0, 0, 0, 1), (" & Bill & ", 2, 5, 'KM1', 'KP1', 1, 0, 0, '', 71, 72, 72, 71, 0, 0, 1, 77.0001, 0, 0, 0, 0, 1), " &
+            "(" & Bill & ", 3, 4, 'KP2', 'KP2', 3, 40, 120, 'well done', 71, 72, 72, 71, 0, 0, 1, 77.0001, 0, 0, 0, 0, 1), (" & Bill & ", 4, 4, 'KD1', 'KD1', 4, 30, 120, '', 71, 73, 72, 71, 0, 0, 1, 78.0001, 0, 0, 0, 0, 1); " &
             "INSERT INTO ServiceModeMaster VALUES (0, '[NONE]'); INSERT INTO SalesPersonMaster VALUES (0, '[None]', ''); INSERT INTO SeatMaster VALUES (0, ''); INSERT INTO SchemeMaster VALUES (0, '[NONE]'); " &
             "INSERT INTO TaxMaster VALUES (0, 'Nil', 0, 0); INSERT INTO MatrixMaster (MatrixID, MatrixName) VALUES (0, ''); INSERT INTO CityMaster VALUES (0, '[NONE]', 0); " &
             "INSERT INTO StateMaster VALUES (0, '[NONE]', 0); INSERT INTO CountryMaster VALUES (0, '[NONE]'); INSERT INTO StreetMaster VALUES (0, ''); INSERT INTO LocalityMaster VALUES (0, ''); " &
@@ -145,6 +145,9 @@ Public Class KitchenTests
         Dim kot = clsDataAccess.ExecuteDataSet(con, printer.PrintingQuery(", CM1.CounterName", "Sale", False, CDbl(Bill), False, True) & " WHERE D.SerialNumber = " & Bill & " ORDER BY D.SrlNo")
         Assert.Equal({"Paneer Tikka 2 GrillPrn KChef 77 Tandoor", "Extra Spicy 1 GrillPrn KChef 77 Tandoor", "Butter Naan 3 GrillPrn KChef 77 Tandoor", "Lime Soda 4 BarPrn KChef 78 "},
                      kot.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r("ProductName"), CInt(r("Quantity")), r("PrinterName"), r("StationName"), r("KOT1"), r("Group"))))
+        Dim plain = clsDataAccess.ExecuteDataSet(con, printer.PrintingQuery(", CM1.CounterName", "Sale", False, CDbl(Bill)) & " WHERE D.SerialNumber = " & Bill & " ORDER BY D.SrlNo")
+        Assert.Equal({"Paneer Tikka GrillPrn KPOS KBillPrn", "Extra Spicy GrillPrn KPOS KBillPrn", "Butter Naan GrillPrn KPOS KBillPrn", "Lime Soda BarPrn KPOS KBillPrn"},
+                     plain.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r("ProductName"), r("PrinterName"), r("VchStationName"), r("LocalBillPrinter"))))
     End Sub
 
     <Fact>

@@ -30,7 +30,8 @@ Public Class PreviewTests
     <Fact>
     Public Sub PreviewWindowShowsTheBillLinesOfTheKotReceipt()
         Dim window = Preview(37).OfType(Of frmPrint).Single()
-        Dim shown = Lines(window.Controls.OfType(Of DevExpress.XtraPrinting.Control.PrintControl).Single().PrintingSystem.Document)
+        Dim shown = String.Join(vbLf, window.Controls.OfType(Of DevExpress.XtraPrinting.Control.PrintControl).Single().Rows.Cast(Of DataGridViewRow).
+                                Select(Function(r) String.Join(" ", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value))))
         Assert.Contains("Masala Tea", shown)
         Assert.Contains("Veg Sandwich", shown)
         Assert.False(window.Visible)
@@ -38,8 +39,6 @@ Public Class PreviewTests
 
     <Fact>
     Public Sub CsvAttachmentHoldsTheLinesAndLeavesThePrintCount()
-        ' the e-mail attachment goes to TempList beside the library (Mono's My.Application.Info)
-        Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(GetType(Printing).Assembly.Location), "TempList"))
         Assert.Empty(Preview(10, EmailAttachmentType.CSV))
         Dim csv = File.ReadAllLines(Printing.AttachmentFilePath)
         Assert.Contains("Cont_ProductChildID", csv(0)) ' the layout's DataMember: ShowPreview's "Data With Container" table
@@ -65,7 +64,6 @@ Public Class PreviewTests
 
     ''' <summary>The CSV e-mail attachment of a report printed through the plain layout (its first result set).</summary>
     Private Function Csv(report As Integer, serial As String, Optional ids As String = "") As String()
-        Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(GetType(Printing).Assembly.Location), "TempList"))
         Assert.Empty(Preview(report, EmailAttachmentType.CSV, serial:=serial, layout:="Standard.repx", ids:=ids))
         Return File.ReadAllLines(Printing.AttachmentFilePath)
     End Function

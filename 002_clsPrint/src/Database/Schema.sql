@@ -242,6 +242,7 @@ CREATE TABLE SaleDetail (
     PrinterID int,
     StationID int,
     UserID int,
+    UserStationID int,
     SeatID int,
     OrderNumber int,
     KOTNumber numeric(18,4),
