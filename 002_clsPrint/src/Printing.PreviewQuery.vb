@@ -5,8 +5,8 @@ Partial Public Class Printing
     ''' ShowPreview names "Session Detail". Tag 37 runs sp_TouchPOSBillPrint in ShowPreview itself.
     ''' Sale documents read their header and line tables, accounting vouchers TransactionMaster and
     ''' TransactionChild, and labels of masters (no serial number) the IDs listed in strHeader, e.g.
-    ''' "'C1', 'C2'" or "C1,C2". Reports built by ShowPreview's later blocks (ledgers, attendance,
-    ''' reservations, e-mailed reports) have no query here.
+    ''' "'C1', 'C2'" or "C1,C2"; ledgers the accounts listed there. Reports built by ShowPreview's later
+    ''' blocks for attendance, reservations and e-mailed reports have no query here.
     ''' </summary>
     Private Function GetPreviewQuery(ByVal strTag As String, ByVal strConstring As String, ByVal StationName As String, ByVal MainDateDisplayFormat As String, _
                                      ByVal MainTimeDisplayFormat As String, ByVal WindowsPrintOption As String, ByVal VoucherOption As String, _
@@ -117,6 +117,55 @@ Partial Public Class Printing
             Case 75 ' reservation labels, with the current location
                 sets = {"SELECT R.ReservationID, R.RoomID, M.PrintName AS RoomName FROM RoomReservationDetail AS R LEFT JOIN RoomMaster AS M ON M.RoomID = R.RoomID " &
                         "WHERE R.ReservationID IN ({I})", "SELECT L.* FROM LocationDetail AS L WHERE L.LocationID = " & MLCurrentLocation}
+            Case 22, 53, 74, 79, 80 ' ledgers of the listed accounts at MLReportLocation, from DateRptFrom to DateRptTo
+                ' An account's postings are its voucher lines and the sale and sale return bills of the
+                ' customers it stands for; those before DateRptFrom make its opening.
+                Dim before As Func(Of String, String) = Function(col) CreateDateWhereCond(col, DateRptFrom, "", Operators.LessThan)
+                Dim inPeriod As Func(Of String, String) = Function(col) CreateDateWhereCond(col, "'" & Replace(DateRptFrom, "'", "''") & "'", "'" & Replace(DateRptTo, "'", "''") & "'")
+                Dim atLocation As Func(Of String, String) = Function(col) CreateLocationWhereCondition(col, MLReportLocation)
+                Dim bills = Function(tbl As String, onDate As Func(Of String, String)) " FROM " & tbl & " AS H INNER JOIN CustomerDetail AS Cu ON Cu.CustomerID = H.CustomerID " &
+                    "LEFT JOIN VoucherMaster AS V ON V.VoucherID = H.VoucherID WHERE Cu.AccountID IN ({I}) AND " & onDate("H.VoucherDate") & " AND " & atLocation("H.LocationID")
+                Dim vouchers = Function(onDate As Func(Of String, String)) " FROM TransactionMaster AS M INNER JOIN TransactionChild AS C ON C.SerialNumber = M.SerialNumber " &
+                    "LEFT JOIN VoucherMaster AS V ON V.VoucherID = M.VoucherID LEFT JOIN CostCenterMaster AS CC ON CC.CostCenterID = C.CostCenterID WHERE C.AccountID IN ({I}) AND " & onDate("M.VoucherDate") & " AND " & atLocation("M.LocationID")
+                Dim postings = Function(onDate As Func(Of String, String)) "(SELECT C.AccountID AS LedgerID, M.SerialNumber, C.ToBy, M.VoucherDate, V.VoucherName AS [Vch Name], " &
+                    "M.VchIDPrefix, M.VchNumber, M.Narration, SUM(C.DebitAmount) AS DebitAmount, SUM(C.CreditAmount) AS CreditAmount" & vouchers(onDate) &
+                    " GROUP BY C.AccountID, M.SerialNumber, C.ToBy, M.VoucherDate, V.VoucherName, M.VchIDPrefix, M.VchNumber, M.Narration UNION ALL " &
+                    "SELECT Cu.AccountID, H.SerialNumber, 0, H.VoucherDate, V.VoucherName, H.VchIDPrefix, H.VchNumber, H.Narration, H.BillAmount, 0" & bills("SaleHeader", onDate) & " UNION ALL " &
+                    "SELECT Cu.AccountID, H.SerialNumber, 0, H.VoucherDate, V.VoucherName, H.VchIDPrefix, H.VchNumber, '', 0, H.BillAmount" & bills("SaleReturnHeader", onDate) & ") AS P"
+                Dim opening As String = "SELECT A.AccountID, ISNULL(SUM(P.DebitAmount), 0) AS DebitAmount, ISNULL(SUM(P.CreditAmount), 0) AS CreditAmount FROM AccountMaster AS A " &
+                    "LEFT JOIN " & postings(before) & " ON P.LedgerID = A.AccountID WHERE A.AccountID IN ({I}) GROUP BY A.AccountID"
+                Dim location As String = "SELECT L.* FROM LocationDetail AS L WHERE " & atLocation("L.LocationID")
+                Dim accountOf As String = " FROM AccountMaster AS A LEFT JOIN AccountWithAdd AS W ON W.AccountID = A.AccountID WHERE A.AccountID IN ({I}) ORDER BY A.AccountName"
+                If CInt(strTag) = 22 Then
+                    ' accounts, ledger lines, location, cost centre lines, bill-wise references, opening (on-account summary)
+                    sets = {"SELECT A.AccountID, A.AccountName, ISNULL(W.Email, '') AS Ledger_Email" & accountOf,
+                        "SELECT P.* FROM " & postings(inPeriod) & " ORDER BY P.LedgerID, P.VoucherDate, P.SerialNumber", location,
+                        "SELECT C.AccountID, C.SerialNumber, C.ToBy, CC.CostCenterName, C.DebitAmount, C.CreditAmount" & vouchers(inPeriod),
+                        "SELECT R.AccountID, R.SerialNumber, R.ToBy, R.RefName, R.RefDate, R.DebitAmount, R.CreditAmount FROM RefMaster AS R WHERE R.AccountID IN ({I}) AND R.SerialNumber IN (SELECT M.SerialNumber" &
+                            vouchers(inPeriod) & ")", opening}
+                Else
+                    ' One header row per voucher and account; its detail rows are the voucher's other accounts. t is
+                    ' "NOT " for journal vouchers and "" for receipts and payments (voucher types 5 and 6).
+                    Dim ofKind = Function(t As String) vouchers(inPeriod) & " AND ISNULL(V.VoucherTypeID, 0) " & t & "IN (5, 6)"
+                    Dim header = Function(t As String) "SELECT M.SerialNumber, V.VoucherName AS [Vch Name], C.AccountID, M.VoucherDate, M.VchIDPrefix, M.VchNumber, M.Narration, " &
+                        "SUM(C.DebitAmount) AS DebitAmount, SUM(C.CreditAmount) AS CreditAmount" & ofKind(t) &
+                        " GROUP BY M.SerialNumber, V.VoucherName, C.AccountID, M.VoucherDate, M.VchIDPrefix, M.VchNumber, M.Narration ORDER BY M.VoucherDate, M.SerialNumber"
+                    Dim detail = Function(t As String) "SELECT X.SerialNumber, X.[Vch Name], X.AccountID, O.AccountID AS ContraAccountID, A.AccountName, O.ToBy, SUM(O.DebitAmount) AS DebitAmount, " &
+                        "SUM(O.CreditAmount) AS CreditAmount FROM (SELECT DISTINCT M.SerialNumber, V.VoucherName AS [Vch Name], C.AccountID" & ofKind(t) & ") AS X " &
+                        "INNER JOIN TransactionChild AS O ON O.SerialNumber = X.SerialNumber AND O.AccountID <> X.AccountID LEFT JOIN AccountMaster AS A ON A.AccountID = O.AccountID " &
+                        "GROUP BY X.SerialNumber, X.[Vch Name], X.AccountID, O.AccountID, A.AccountName, O.ToBy"
+                    Dim bill = Function(tbl As String, debit As String, credit As String) "SELECT H.SerialNumber, Cu.AccountID, H.VoucherDate, V.VoucherName, H.VchIDPrefix, H.VchNumber, " &
+                        debit & " AS DebitAmount, " & credit & " AS CreditAmount" & bills(tbl, inPeriod) & " ORDER BY H.VoucherDate, H.SerialNumber"
+                    Dim billLines = Function(tbl As String, lineTbl As String) "SELECT D.SerialNumber, D.SrlNo, D.ProductID, P.ProductName, D.Quantity, D.SaleRate, D.FinalSaleAmount FROM " & lineTbl &
+                        " AS D LEFT JOIN ProductMaster AS P ON P.ProductID = D.ProductID WHERE D.SerialNumber IN (SELECT H.SerialNumber" & bills(tbl, inPeriod) & ") ORDER BY D.SerialNumber, D.SrlNo"
+                    ' Account, Location, Opening, Others (the period), then journal, sale, sale return and receipt/payment headers with their details
+                    sets = {"SELECT A.AccountID, A.AccountName, W.Address1, W.Address2, W.Address3, W.CityName, W.Phone, ISNULL(W.Email, '') AS Email, " &
+                            "ISNULL((SELECT MAX(EMail) FROM CustomerDetail WHERE AccountID = A.AccountID), '') AS Email4Cust, " &
+                            "ISNULL((SELECT MAX(EMailA) FROM CustomerDetail WHERE AccountID = A.AccountID), '') AS Email4CustA" & accountOf,
+                        location, opening, "SELECT '" & Replace(DateRptFrom, "'", "''") & "' AS DateFrom, '" & Replace(DateRptTo, "'", "''") & "' AS DateTo",
+                        header("NOT "), detail("NOT "), bill("SaleHeader", "H.BillAmount", "0"), billLines("SaleHeader", "SaleDetail"),
+                        bill("SaleReturnHeader", "0", "H.BillAmount"), billLines("SaleReturnHeader", "SaleReturnDetail"), header(""), detail("")}
+                End If
             Case Else
                 Throw New NotSupportedException("No preview query for report " & strTag)
         End Select

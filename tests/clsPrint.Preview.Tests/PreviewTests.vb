@@ -17,9 +17,9 @@ Public Class PreviewTests
     ''' <summary>Runs ShowPreview for the report while a timer closes every window it opens; returns those windows.</summary>
     Private Function Preview(report As Integer, Optional attachment As EmailAttachmentType = EmailAttachmentType.None, Optional fastPrint As Boolean = False,
                              Optional directPrint As Boolean = False, Optional design As String = "", Optional serial As String = Bill,
-                             Optional layout As String = "POSInvoice.repx", Optional ids As String = "") As List(Of Form)
+                             Optional layout As String = "POSInvoice.repx", Optional ids As String = "", Optional dateFrom As String = "", Optional dateTo As String = "") As List(Of Form)
         Dim printer As New Printing ' made on the thread that shows its windows
-        Return FormsShownBy(Sub() printer.ShowPreview(report & "~" & serial & "~" & layout & "~" & design & "~" & ids & "~", conString, "POS1", "dd/MM/yyyy", "HH:mm", "", "", 2, 3, 2, 2, "", "", "", 1, "1",
+        Return FormsShownBy(Sub() printer.ShowPreview(report & "~" & serial & "~" & layout & "~" & design & "~" & ids & "~", conString, "POS1", "dd/MM/yyyy", "HH:mm", "", "", 2, 3, 2, 2, dateFrom, "", dateTo, 1, "1",
                                                       False, attachment, fastPrint, directPrint), 300)
     End Function
 
@@ -93,6 +93,41 @@ Public Class PreviewTests
         Assert.Equal(3, lines.Length)
         Assert.Contains(lines, Function(l) l.Contains("Anil Rao"))
         Assert.Contains(lines, Function(l) l.Contains("Sara Dsouza"))
+    End Sub
+
+    <Fact>
+    Public Sub LedgersShowEachAccountsOpeningAndPostingsOfThePeriod()
+        Dim sql = "INSERT INTO AccountMaster (AccountID, AccountName) VALUES (9201, 'Ravi Stores'), (9202, 'Sunil Foods'); " &
+            "INSERT INTO AccountWithAdd (AccountID, AccountName, Email) VALUES (9201, 'Ravi Stores', 'accounts@ravi.in'); " &
+            "INSERT INTO CustomerDetail (CustomerID, CustomerName, AccountID, EMail, EMailA) VALUES ('PVL1', 'Ravi', 9201, 'ravi@mail.in', 'ravi@home.in'), ('PVL2', 'Sunil', 9202, '', ''); " &
+            "INSERT INTO VoucherMaster (VoucherID, VoucherName, VoucherTypeID) VALUES (9201, 'Journal', 4), (9202, 'Receipt', 5); " &
+            "INSERT INTO TransactionMaster (SerialNumber, VoucherID, VoucherDate, VchNumber, LocationID) VALUES (9201.0001, 9201, '2024-03-15', 1, 1), " &
+            "(9202.0001, 9201, '2024-04-05', 2, 1), (9203.0001, 9202, '2024-04-10', 3, 1), (9207.0001, 9201, '2024-04-11', 4, 2); " &
+            "INSERT INTO TransactionChild (SerialNumber, AccountID, CostCenterID, ToBy, DebitAmount, CreditAmount) VALUES (9201.0001, 9201, 1, 1, 100, 0), (9201.0001, 9202, 1, 2, 0, 100), " &
+            "(9202.0001, 9201, 1, 1, 40, 0), (9202.0001, 9202, 1, 2, 0, 40), (9203.0001, 9202, 1, 1, 30, 0), (9203.0001, 9201, 1, 2, 0, 30), (9207.0001, 9201, 1, 1, 7, 0); " &
+            "INSERT INTO SaleHeader (SerialNumber, VoucherDate, VchNumber, LocationID, CustomerID, BillAmount) VALUES (9204.0001, '2024-04-12', 4, 1, 'PVL1', 250), " &
+            "(9206.0001, '2024-03-20', 6, 1, 'PVL2', 500), (9208.0001, '2024-05-02', 8, 1, 'PVL1', 900); " &
+            "INSERT INTO SaleDetail (SerialNumber, SrlNo, ProductID, Quantity, FinalSaleAmount) VALUES (9204.0001, 1, 'PV1', 5, 250); " &
+            "INSERT INTO SaleReturnHeader (SerialNumber, VoucherDate, VchNumber, LocationID, CustomerID, BillAmount) VALUES (9205.0001, '2024-04-20', 5, 1, 'PVL2', 60)"
+        clsDataAccess.ExecuteNonQuery(conString, "DELETE FROM AccountMaster WHERE AccountID IN (9201, 9202); DELETE FROM AccountWithAdd WHERE AccountID = 9201; " &
+            "DELETE FROM CustomerDetail WHERE CustomerID IN ('PVL1', 'PVL2'); DELETE FROM VoucherMaster WHERE VoucherID IN (9201, 9202); " &
+            "DELETE FROM TransactionMaster WHERE SerialNumber BETWEEN 9201 AND 9208; DELETE FROM TransactionChild WHERE SerialNumber BETWEEN 9201 AND 9208; " &
+            "DELETE FROM SaleHeader WHERE SerialNumber BETWEEN 9201 AND 9208; DELETE FROM SaleDetail WHERE SerialNumber BETWEEN 9201 AND 9208; " &
+            "DELETE FROM SaleReturnHeader WHERE SerialNumber BETWEEN 9201 AND 9208; " & sql)
+        ' April at location 1: the opening is what was posted before, May and location 2 are left out.
+        Dim ledger = Function(report As Integer) CType(Preview(report, design:="Design", serial:="0", layout:="Standard.repx", ids:="9201, 9202", dateFrom:="04/01/2024",
+                                                               dateTo:="04/30/2024").OfType(Of DevExpress.XtraReports.UserDesigner.XRDesignFormEx).Single().Report.DataSource, DataSet)
+        Dim amount = Function(r As DataRow) CDec(r("DebitAmount") - r("CreditAmount")).ToString("0")
+        Dim ds = ledger(80)
+        Assert.Equal({"Ravi Stores: 100 40 250 -30 | Sunil Foods Masala Tea Sunil Foods", "Sunil Foods: 400 -40 -60 30 | Ravi Stores Ravi Stores"},
+                     ds.Tables("Account").Rows.Cast(Of DataRow).Select(Function(a) a("AccountName") & ": " &
+                        String.Join(" ", {"Opening", "JournalHeader", "SaleHeader", "SaleReturnHeader", "RectPmntHeader"}.SelectMany(Function(rel) a.GetChildRows(rel)).Select(amount)) & " | " &
+                        String.Join(" ", {"JournalHeader", "SaleHeader", "RectPmntHeader"}.SelectMany(Function(rel) a.GetChildRows(rel)).SelectMany(Function(h) h.GetChildRows(h.Table.ChildRelations(0))).
+                            Select(Function(d) d(If(d.Table.Columns.Contains("ProductName"), "ProductName", "AccountName"))))))
+        Assert.Equal("ravi@mail.in; ravi@home.in", Printing.EmailID) ' the first account's customer addresses
+        ds = ledger(22)
+        Assert.Equal({"Ravi Stores: 100 | 40 -30 250", "Sunil Foods: 400 | -40 30 -60"}, ds.Tables(0).Rows.Cast(Of DataRow).Select(Function(a) a("AccountName") & ": " &
+                     String.Join(" ", a.GetChildRows("OS Summary").Select(amount)) & " | " & String.Join(" ", a.GetChildRows("MasterDetail").Select(amount))))
     End Sub
 
     Private Function IsPrinted() As Integer

@@ -445,6 +445,7 @@ CREATE TABLE CustomerDetail (
     MobileA nvarchar(50),
     FaxA nvarchar(50),
     WebsiteA nvarchar(100),
+    EMailA nvarchar(100),
     AllowCreditSale bit,
     AccountID int,
     CardTypeName nvarchar(50),
