@@ -16,12 +16,13 @@ dotnet build PosBackOffice.slnx -nologo || status=1
 log=$(mktemp)
 passed=0; failed=0
 for proj in tests/*/*.??proj; do
-  for attempt in 1 2 3; do
+  for attempt in 1 2 3 4 5; do
     dotnet test "$proj" -nologo 2>&1 | tee "$log"
     rc=${PIPESTATUS[0]}
     # Xvfb now and then refuses a new X connection (XOpenDisplay fails): that run says nothing of the tests.
-    [ "$rc" -ne 0 ] && [ "$attempt" -lt 3 ] && grep -q "Could not open display" "$log" || break
+    [ "$rc" -ne 0 ] && [ "$attempt" -lt 5 ] && grep -q "Could not open display" "$log" || break
     echo "$proj: the X server refused the connection; running it again"
+    sleep 2
   done
   counts=$(sed -nE 's/.*Failed: +([0-9]+), Passed: +([0-9]+),.*/\1 \2/p' "$log" | tail -1)
   if [ -n "$counts" ]; then
