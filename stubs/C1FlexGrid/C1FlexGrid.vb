@@ -224,11 +224,12 @@ Namespace C1.Win.C1FlexGrid
         Public Property Width As Integer = 80
     End Class
 
-    Public Class RowCollection
-        Private ReadOnly items As New List(Of Row)
+    ''' <summary>Rows or columns: the first Fixed are the grid's fixed ones; setting Count adds or drops items at the end.</summary>
+    Public Class ItemCollection(Of T As New)
+        Protected ReadOnly items As New List(Of T)
         Public Property Fixed As Integer
 
-        Default Public ReadOnly Property Item(index As Integer) As Row
+        Default Public ReadOnly Property Item(index As Integer) As T
             Get
                 Return items(index)
             End Get
@@ -239,10 +240,14 @@ Namespace C1.Win.C1FlexGrid
                 Return items.Count
             End Get
             Set(value As Integer)
-                While items.Count < value : items.Add(New Row) : End While
+                While items.Count < value : items.Add(New T) : End While
                 If items.Count > value Then items.RemoveRange(value, items.Count - value)
             End Set
         End Property
+    End Class
+
+    Public Class RowCollection
+        Inherits ItemCollection(Of Row)
 
         Friend Sub Insert(index As Integer, row As Row)
             items.Insert(index, row)
@@ -254,24 +259,7 @@ Namespace C1.Win.C1FlexGrid
     End Class
 
     Public Class ColumnCollection
-        Private ReadOnly items As New List(Of Column)
-        Public Property Fixed As Integer
-
-        Default Public ReadOnly Property Item(index As Integer) As Column
-            Get
-                Return items(index)
-            End Get
-        End Property
-
-        Public Property Count As Integer
-            Get
-                Return items.Count
-            End Get
-            Set(value As Integer)
-                While items.Count < value : items.Add(New Column) : End While
-                If items.Count > value Then items.RemoveRange(value, items.Count - value)
-            End Set
-        End Property
+        Inherits ItemCollection(Of Column)
     End Class
 
     Public Class CellRange
