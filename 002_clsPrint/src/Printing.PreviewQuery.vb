@@ -5,8 +5,8 @@ Partial Public Class Printing
     ''' ShowPreview names "Session Detail". Tag 37 runs sp_TouchPOSBillPrint in ShowPreview itself.
     ''' Sale documents read their header and line tables, accounting vouchers TransactionMaster and
     ''' TransactionChild, and labels of masters (no serial number) the IDs listed in strHeader, e.g.
-    ''' "'C1', 'C2'" or "C1,C2"; ledgers the accounts listed there. Reports built by ShowPreview's later
-    ''' blocks for attendance, reservations and e-mailed reports have no query here.
+    ''' "'C1', 'C2'" or "C1,C2"; ledgers, pay slips, reservations and customers the IDs listed there; reports of a
+    ''' period read DateRptFrom to DateRptTo at MLReportLocation.
     ''' </summary>
     Private Function GetPreviewQuery(ByVal strTag As String, ByVal strConstring As String, ByVal StationName As String, ByVal MainDateDisplayFormat As String, _
                                      ByVal MainTimeDisplayFormat As String, ByVal WindowsPrintOption As String, ByVal VoucherOption As String, _
@@ -45,6 +45,14 @@ Partial Public Class Printing
         Dim costCentres As String = "SELECT C.SerialNumber, C.AccountID, C.ToBy, CC.CostCenterName, C.DebitAmount, C.CreditAmount FROM TransactionChild AS C " &
             "LEFT JOIN CostCenterMaster AS CC ON CC.CostCenterID = C.CostCenterID WHERE C.SerialNumber = {S}"
         Dim references As String = "SELECT SerialNumber, AccountID, ToBy, RefName, RefDate, DebitAmount, CreditAmount FROM RefMaster WHERE SerialNumber = {S}"
+        ' The period DateRptFrom to DateRptTo, the report locations (MLReportLocation) and both together on a table's VoucherDate and LocationID.
+        Dim inPeriod As Func(Of String, String) = Function(col) CreateDateWhereCond(col, "'" & Replace(DateRptFrom, "'", "''") & "'", "'" & Replace(DateRptTo, "'", "''") & "'")
+        Dim atLocation As Func(Of String, String) = Function(col) CreateLocationWhereCondition(col, MLReportLocation)
+        Dim ofPeriod = Function(t As String) " WHERE " & inPeriod(t & ".VoucherDate") & " AND " & atLocation(t & ".LocationID")
+        Dim location As String = "SELECT L.* FROM LocationDetail AS L WHERE " & atLocation("L.LocationID")
+        Dim current As String = "SELECT L.* FROM LocationDetail AS L WHERE L.LocationID = " & MLCurrentLocation
+        Dim reservations As String = "SELECT R.ReservationID, R.RoomID, M.PrintName AS RoomName FROM RoomReservationDetail AS R LEFT JOIN RoomMaster AS M ON M.RoomID = R.RoomID " &
+            "WHERE R.ReservationID IN ({I})"
         Dim sets As String()
         Select Case CInt(strTag)
             Case 10
@@ -115,14 +123,11 @@ Partial Public Class Printing
             Case 54 ' ledger labels
                 sets = {account & "({I})"}
             Case 75 ' reservation labels, with the current location
-                sets = {"SELECT R.ReservationID, R.RoomID, M.PrintName AS RoomName FROM RoomReservationDetail AS R LEFT JOIN RoomMaster AS M ON M.RoomID = R.RoomID " &
-                        "WHERE R.ReservationID IN ({I})", "SELECT L.* FROM LocationDetail AS L WHERE L.LocationID = " & MLCurrentLocation}
+                sets = {reservations, current}
             Case 22, 53, 74, 79, 80 ' ledgers of the listed accounts at MLReportLocation, from DateRptFrom to DateRptTo
                 ' An account's postings are its voucher lines and the sale and sale return bills of the
                 ' customers it stands for; those before DateRptFrom make its opening.
                 Dim before As Func(Of String, String) = Function(col) CreateDateWhereCond(col, DateRptFrom, "", Operators.LessThan)
-                Dim inPeriod As Func(Of String, String) = Function(col) CreateDateWhereCond(col, "'" & Replace(DateRptFrom, "'", "''") & "'", "'" & Replace(DateRptTo, "'", "''") & "'")
-                Dim atLocation As Func(Of String, String) = Function(col) CreateLocationWhereCondition(col, MLReportLocation)
                 Dim bills = Function(tbl As String, onDate As Func(Of String, String)) " FROM " & tbl & " AS H INNER JOIN CustomerDetail AS Cu ON Cu.CustomerID = H.CustomerID " &
                     "LEFT JOIN VoucherMaster AS V ON V.VoucherID = H.VoucherID WHERE Cu.AccountID IN ({I}) AND " & onDate("H.VoucherDate") & " AND " & atLocation("H.LocationID")
                 Dim vouchers = Function(onDate As Func(Of String, String)) " FROM TransactionMaster AS M INNER JOIN TransactionChild AS C ON C.SerialNumber = M.SerialNumber " &
@@ -134,7 +139,6 @@ Partial Public Class Printing
                     "SELECT Cu.AccountID, H.SerialNumber, 0, H.VoucherDate, V.VoucherName, H.VchIDPrefix, H.VchNumber, '', 0, H.BillAmount" & bills("SaleReturnHeader", onDate) & ") AS P"
                 Dim opening As String = "SELECT A.AccountID, ISNULL(SUM(P.DebitAmount), 0) AS DebitAmount, ISNULL(SUM(P.CreditAmount), 0) AS CreditAmount FROM AccountMaster AS A " &
                     "LEFT JOIN " & postings(before) & " ON P.LedgerID = A.AccountID WHERE A.AccountID IN ({I}) GROUP BY A.AccountID"
-                Dim location As String = "SELECT L.* FROM LocationDetail AS L WHERE " & atLocation("L.LocationID")
                 Dim accountOf As String = " FROM AccountMaster AS A LEFT JOIN AccountWithAdd AS W ON W.AccountID = A.AccountID WHERE A.AccountID IN ({I}) ORDER BY A.AccountName"
                 If CInt(strTag) = 22 Then
                     ' accounts, ledger lines, location, cost centre lines, bill-wise references, opening (on-account summary)
@@ -166,6 +170,82 @@ Partial Public Class Printing
                         header("NOT "), detail("NOT "), bill("SaleHeader", "H.BillAmount", "0"), billLines("SaleHeader", "SaleDetail"),
                         bill("SaleReturnHeader", "0", "H.BillAmount"), billLines("SaleReturnHeader", "SaleReturnDetail"), header(""), detail("")}
                 End If
+            Case 56 ' pay slips of the listed employees: Employee, Company, Attendance, Earning, Deduction and Location (of MLCurrentLocation)
+                Dim pay = Function(kinds As String) "SELECT P.EmpID, P.PayName, SUM(P.Amount) AS Amount FROM EmployeePay AS P WHERE P.EmpID IN ({I}) AND " & inPeriod("P.PayDate") &
+                    " AND P.PayTypeID IN (" & kinds & ") GROUP BY P.EmpID, P.PayName ORDER BY P.EmpID, P.PayName"
+                sets = {"SELECT E.* FROM EmployeeMaster AS E WHERE E.EmpID IN ({I}) ORDER BY E.EmpName", current,
+                        "SELECT A.EmpID, A.AttendanceDate FROM EmployeeAttendance AS A WHERE A.EmpID IN ({I}) AND " & inPeriod("A.AttendanceDate") & " ORDER BY A.EmpID, A.AttendanceDate",
+                        pay(CInt(OptionResult.Earnings)), pay(CInt(OptionResult.Deductions) & ", " & CInt(OptionResult.Statutory_Deduction)), current}
+            Case 58, 59 ' hotel bill and check-in card: the listed reservations, the sale bills charged to them (GroupOn: the bill) and those bills' lines
+                sets = {reservations, "SELECT H.ReservationID, H.SerialNumber AS GroupOn, H.VchIDPrefix, H.VchNumber, H.VoucherDate, H.BillAmount FROM SaleHeader AS H " &
+                            "WHERE H.ReservationID IN ({I}) ORDER BY H.VoucherDate, H.SerialNumber",
+                        "SELECT D.SerialNumber AS GroupOn, D.SrlNo, D.ProductID, P.ProductName, D.Quantity, D.SaleRate, D.FinalSaleAmount FROM SaleDetail AS D LEFT JOIN ProductMaster AS P " &
+                            "ON P.ProductID = D.ProductID WHERE D.SerialNumber IN (SELECT SerialNumber FROM SaleHeader WHERE ReservationID IN ({I})) ORDER BY D.SerialNumber, D.SrlNo"}
+            Case 72 ' trip sheet: the period's home delivery bills at MLReportLocation, the location, then those bills' payments
+                Dim trips As String = " FROM SaleHeader AS H" & ofPeriod("H") & " AND H.HDSerial <> 0"
+                sets = {"SELECT H.SerialNumber, H.HDSerial, H.VchIDPrefix, H.VchNumber, H.VoucherDate, H.CustomerID, H.CompanyName, H.Address1, H.Address2, H.Address3, H.BillAmount" &
+                            trips & " ORDER BY H.HDSerial", location, payment.Replace("= {S}", "IN (SELECT H.SerialNumber" & trips & ")")}
+            Case 78 ' customer due service: the listed customers, the lines of their sale orders that no bill names in BillReference, without
+                ' and with a unit set aside (ProductChildID), and the lines of each one's latest sale bill
+                Dim pending = Function(t As String) "SELECT O.CustomerID, O.SerialNumber, O.VchIDPrefix, O.VchNumber, O.VoucherDate, O.DeliveryDate, D.SrlNo, D.ProductID, P.ProductName, " &
+                    "ISNULL(D.ProductChildID, '') AS ProductChildID, D.Quantity, D.FinalSaleAmount FROM SaleOrderHeader AS O INNER JOIN SaleOrderDetail AS D ON D.SerialNumber = O.SerialNumber " &
+                    "LEFT JOIN ProductMaster AS P ON P.ProductID = D.ProductID WHERE O.CustomerID IN ({I}) AND ISNULL(D.ProductChildID, '') " & t & " '' AND NOT EXISTS " &
+                    "(SELECT B.SerialNumber FROM SaleHeader AS B WHERE B.BillReference = CONVERT(nvarchar(50), O.SerialNumber)) ORDER BY O.VoucherDate, D.SrlNo"
+                sets = {customer & "({I})", pending("="), pending("<>"), "SELECT H.CustomerID, H.SerialNumber, H.VchIDPrefix, H.VchNumber, H.VoucherDate, D.SrlNo, D.ProductID, P.ProductName, " &
+                        "D.Quantity, D.FinalSaleAmount" & fromLines & "WHERE H.CustomerID IN ({I}) AND H.VoucherDate = (SELECT MAX(B.VoucherDate) FROM {H} AS B WHERE B.CustomerID = H.CustomerID) " &
+                        "ORDER BY H.CustomerID, D.SrlNo"}
+            Case 62, 63, 64, 65, 66, 67, 68, 69, 70, 71, 82, 83, 84, 85, 86, 90, 91
+                ' E-mailed reports: the locations of MLReportLocation (LinkLoc), then the report's rows at each, under their LinkLoc.
+                Dim sale As String = " FROM SaleHeader AS H INNER JOIN SaleDetail AS D ON D.SerialNumber = H.SerialNumber LEFT JOIN ProductMaster AS P ON P.ProductID = D.ProductID " &
+                    "LEFT JOIN ProductGroupMaster AS G ON G.ProductGroupID = P.ProductGroupID LEFT JOIN CancellationReasonMaster AS R ON R.CancellationReasonID = D.CancellationReasonID" & ofPeriod("H")
+                ' Bills, quantity and amount sold by the columns of X named, e.g. ", X.VoucherDay" for each day.
+                Dim salesBy = Function(cols As String) "SELECT X.LinkLoc" & cols & ", COUNT(DISTINCT X.SerialNumber) AS Bills, SUM(X.Quantity) AS Quantity, SUM(X.Amount) AS Amount FROM " &
+                    "(SELECT H.LocationID AS LinkLoc, CONVERT(DATETIME, CONVERT(VARCHAR, H.VoucherDate, 111), 102) AS VoucherDay, H.SerialNumber, D.ProductID, P.ProductName, G.ProductGroupName, " &
+                    "D.Quantity, D.FinalSaleAmount AS Amount" & sale & ") AS X GROUP BY X.LinkLoc" & cols & " ORDER BY X.LinkLoc" & cols
+                ' What each mode of payment took at sale, sale return and sale order bills, by user; the X and Z reports add the cash counted.
+                Dim paid = Function(tbl As String, amount As String) "SELECT H.LocationID AS LinkLoc, H.UserID, P.MOPID, 0 AS Opening, " & amount & " AS Amount, 0 AS Closing FROM " & tbl &
+                    "Header AS H INNER JOIN " & tbl & "Payment AS P ON P.SerialNumber = H.SerialNumber" & ofPeriod("H")
+                Dim payments As String = paid("Sale", "P.Amount - P.ReturnAmount") & " UNION ALL " & paid("SaleReturn", "P.ReturnAmount - P.Amount") & " UNION ALL " & paid("SaleOrder", "P.Amount - P.ReturnAmount")
+                Dim byMop = Function(rows As String, cols As String) "SELECT X.LinkLoc, " & cols & ", SUM(X.Opening) AS Opening, SUM(X.Amount) AS Amount, SUM(X.Closing) AS Closing FROM (" & rows &
+                    ") AS X INNER JOIN ModeOfPayment AS M ON M.MOPID = X.MOPID LEFT JOIN UserMaster AS U ON U.UserID = X.UserID GROUP BY X.LinkLoc, " & cols & " ORDER BY X.LinkLoc, " & cols
+                Dim report As String()
+                Select Case CInt(strTag)
+                    Case 62 : report = {byMop(payments, "U.UserName, M.MOPName")} ' MOP summary
+                    Case 63 ' stock on hand
+                        report = {"SELECT S.LocationID AS LinkLoc, P.PrintName AS ProductName, SUM(S.Quantity) AS StkQty, SUM(S.Quantity * S.SRate) AS StkAmt FROM Stock AS S INNER JOIN ProductDetail AS P " &
+                                  "ON P.ProductID = S.ProductID WHERE " & atLocation("S.LocationID") & " GROUP BY S.LocationID, P.PrintName HAVING SUM(S.Quantity) > 0 ORDER BY S.LocationID, P.PrintName"}
+                    Case 64 ' sale report: quantities leave out sale types 5 and 6, and lines of no amount are left out
+                        report = {"SELECT H.LocationID AS LinkLoc, D.ProductID, P.PrintName AS ProductName, SUM(CASE WHEN D.SaleType <> 5 AND D.SaleType <> 6 THEN D.Quantity ELSE 0 END) AS Quantity, " &
+                                  "SUM(D.FinalSaleAmount) AS SaleAmt" & sale & " AND D.FinalSaleAmount <> 0 GROUP BY H.LocationID, D.ProductID, P.PrintName ORDER BY H.LocationID, P.PrintName"}
+                    Case 65, 66 ' Z and X reports
+                        report = {byMop(payments & " UNION ALL SELECT H.LocationID, H.UserID, H.MOPID, H.Opening, 0, H.Closing FROM CashDrawerBalancing AS H" & ofPeriod("H"), "M.MOPName")}
+                    Case 67 : report = {salesBy(", X.ProductGroupName")} ' day end with group
+                    Case 68 : report = {salesBy(", X.ProductID, X.ProductName")} ' day end without group
+                    Case 69 : report = {salesBy(", X.VoucherDay")} ' daily report
+                    Case 70 ' length of seating
+                        report = {"SELECT H.LocationID AS LinkLoc, H.SerialNumber, H.VchNumber, H.TableName, H.NoOfPax, H.DateTimeIn, H.DateTimeOut, DATEDIFF(mi, H.DateTimeIn, H.DateTimeOut) AS Minutes " &
+                                  "FROM SaleHeader AS H" & ofPeriod("H") & " ORDER BY H.LocationID, H.DateTimeIn"}
+                    Case 71 ' units expiring in the period, at the location of their LocationCode
+                        report = {"SELECT L.LocationID AS LinkLoc, C.ProductChildID, C.ProductID, P.ProductName, C.MfgDate, C.ExpDate FROM ProductChildMaster AS C INNER JOIN LocationMaster AS L " &
+                                  "ON L.LocationCode = C.LocationCode LEFT JOIN ProductMaster AS P ON P.ProductID = C.ProductID WHERE " & inPeriod("C.ExpDate") & " AND " & atLocation("L.LocationID") &
+                                  " ORDER BY L.LocationID, C.ExpDate"}
+                    Case 82, 85 ' audits: reprinted bills, then cancelled lines
+                        report = {"SELECT H.LocationID AS LinkLoc, H.SerialNumber, H.VchIDPrefix, H.VchNumber, H.VoucherDate, U.UserName, H.BillAmount, H.IsPrinted - 1 AS Reprints FROM SaleHeader AS H " &
+                                  "LEFT JOIN UserMaster AS U ON U.UserID = H.UserID" & ofPeriod("H") & " AND H.IsPrinted > 1 ORDER BY H.LocationID, H.SerialNumber",
+                            "SELECT H.LocationID AS LinkLoc, H.SerialNumber, H.VchNumber, D.SrlNo, D.ProductID, P.ProductName, D.Quantity, D.FinalSaleAmount, R.CancellationReasonName" & sale &
+                                  " AND D.CancellationReasonID <> 0 ORDER BY H.LocationID, H.SerialNumber, D.SrlNo"}
+                    Case 83 ' cash sheet
+                        report = {"SELECT H.LocationID AS LinkLoc, H.VoucherDate, H.BatchID, U.UserName, M.MOPName, H.Opening, H.Closing FROM CashDrawerBalancing AS H INNER JOIN ModeOfPayment AS M " &
+                                  "ON M.MOPID = H.MOPID LEFT JOIN UserMaster AS U ON U.UserID = H.UserID" & ofPeriod("H") & " ORDER BY H.LocationID, H.VoucherDate"}
+                    Case 86 ' audit of masters: the change sets sent to each location
+                        report = {"SELECT O.LocationID AS LinkLoc, O.ID, O.OutBoxXML, O.IsUploaded FROM OutBoxData AS O WHERE " & atLocation("O.LocationID") & " ORDER BY O.LocationID, O.ID"}
+                    Case 90 ' replenishment: stock on hand beside what the period sold
+                        report = {"SELECT X.LinkLoc, X.ProductID, P.ProductName, SUM(X.Stock) AS Stock, SUM(X.Sold) AS Sold FROM (SELECT S.LocationID AS LinkLoc, S.ProductID, S.Quantity AS Stock, " &
+                                  "0 AS Sold FROM Stock AS S WHERE " & atLocation("S.LocationID") & " UNION ALL SELECT H.LocationID, D.ProductID, 0, D.Quantity" & sale & ") AS X " &
+                                  "LEFT JOIN ProductMaster AS P ON P.ProductID = X.ProductID GROUP BY X.LinkLoc, X.ProductID, P.ProductName ORDER BY X.LinkLoc, P.ProductName"}
+                    Case Else : report = {salesBy("")} ' 84 and 91: each location's totals
+                End Select
+                sets = {"SELECT L.LocationID AS LinkLoc, L.* FROM LocationDetail AS L WHERE " & atLocation("L.LocationID")}.Concat(report).ToArray()
             Case Else
                 Throw New NotSupportedException("No preview query for report " & strTag)
         End Select

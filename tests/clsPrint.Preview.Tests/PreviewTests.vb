@@ -14,13 +14,28 @@ Public Class PreviewTests
             "INSERT INTO ProductMaster (ProductID, ProductName, PrintName) VALUES ('PV1', 'Masala Tea', 'Masala Tea'), ('PV2', 'Veg Sandwich', 'Veg Sandwich')")
     End Sub
 
+    Private printer As Printing
+
     ''' <summary>Runs ShowPreview for the report while a timer closes every window it opens; returns those windows.</summary>
     Private Function Preview(report As Integer, Optional attachment As EmailAttachmentType = EmailAttachmentType.None, Optional fastPrint As Boolean = False,
                              Optional directPrint As Boolean = False, Optional design As String = "", Optional serial As String = Bill,
-                             Optional layout As String = "POSInvoice.repx", Optional ids As String = "", Optional dateFrom As String = "", Optional dateTo As String = "") As List(Of Form)
-        Dim printer As New Printing ' made on the thread that shows its windows
-        Return FormsShownBy(Sub() printer.ShowPreview(report & "~" & serial & "~" & layout & "~" & design & "~" & ids & "~", conString, "POS1", "dd/MM/yyyy", "HH:mm", "", "", 2, 3, 2, 2, dateFrom, "", dateTo, 1, "1",
-                                                      False, attachment, fastPrint, directPrint), 300)
+                             Optional layout As String = "POSInvoice.repx", Optional ids As String = "", Optional dateFrom As String = "", Optional dateTo As String = "",
+                             Optional locations As String = "1", Optional printInvoice As Boolean = False) As List(Of Form)
+        printer = New Printing ' made on the thread that shows its windows
+        Return FormsShownBy(Sub() printer.ShowPreview(report & "~" & serial & "~" & layout & "~" & design & "~" & ids & "~", conString, "POS1", "dd/MM/yyyy", "HH:mm", "", "", 2, 3, 2, 2, dateFrom, "", dateTo, 1, locations,
+                                                      False, attachment, fastPrint, directPrint, bPrintInvoice:=printInvoice, strFile:=layout), 300)
+    End Function
+
+    ''' <summary>The data set the designer opens with for a report of the listed IDs (no serial number), in June 2026 unless told.</summary>
+    Private Function Designed(report As Integer, ids As String, Optional dateFrom As String = "06/01/2026", Optional dateTo As String = "06/30/2026", Optional locations As String = "1") As DataSet
+        Return CType(Preview(report, design:="Design", serial:="0", layout:="Standard.repx", ids:=ids, dateFrom:=dateFrom, dateTo:=dateTo, locations:=locations).
+                     OfType(Of DevExpress.XtraReports.UserDesigner.XRDesignFormEx).Single().Report.DataSource, DataSet)
+    End Function
+
+    ''' <summary>Each row of the table as its name column, then for each relation named its child rows' chosen columns (amounts as whole numbers).</summary>
+    Private Function Tree(table As DataTable, name As String, relations As String(), ParamArray columns As String()) As String()
+        Return table.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(name)) & ": " & String.Join(" | ", relations.Select(Function(rel) String.Join(", ", r.GetChildRows(rel).Select(
+            Function(c) String.Join(" ", columns.Select(Function(col) If(TypeOf c(col) Is Decimal, CDec(c(col)).ToString("0"), c(col))))))))).ToArray()
     End Function
 
     Private Function Lines(table As DataTable) As String
@@ -115,8 +130,7 @@ Public Class PreviewTests
             "DELETE FROM SaleHeader WHERE SerialNumber BETWEEN 9201 AND 9208; DELETE FROM SaleDetail WHERE SerialNumber BETWEEN 9201 AND 9208; " &
             "DELETE FROM SaleReturnHeader WHERE SerialNumber BETWEEN 9201 AND 9208; " & sql)
         ' April at location 1: the opening is what was posted before, May and location 2 are left out.
-        Dim ledger = Function(report As Integer) CType(Preview(report, design:="Design", serial:="0", layout:="Standard.repx", ids:="9201, 9202", dateFrom:="04/01/2024",
-                                                               dateTo:="04/30/2024").OfType(Of DevExpress.XtraReports.UserDesigner.XRDesignFormEx).Single().Report.DataSource, DataSet)
+        Dim ledger = Function(report As Integer) Designed(report, "9201, 9202", "04/01/2024", "04/30/2024")
         Dim amount = Function(r As DataRow) CDec(r("DebitAmount") - r("CreditAmount")).ToString("0")
         Dim ds = ledger(80)
         Assert.Equal({"Ravi Stores: 100 40 250 -30 | Sunil Foods Masala Tea Sunil Foods", "Sunil Foods: 400 -40 -60 30 | Ravi Stores Ravi Stores"},
@@ -128,6 +142,58 @@ Public Class PreviewTests
         ds = ledger(22)
         Assert.Equal({"Ravi Stores: 100 | 40 -30 250", "Sunil Foods: 400 | -40 30 -60"}, ds.Tables(0).Rows.Cast(Of DataRow).Select(Function(a) a("AccountName") & ": " &
                      String.Join(" ", a.GetChildRows("OS Summary").Select(amount)) & " | " & String.Join(" ", a.GetChildRows("MasterDetail").Select(amount))))
+    End Sub
+
+    <Fact>
+    Public Sub EmailedReportsGiveEachLocationsRowsUnderItsLinkLoc()
+        clsDataAccess.ExecuteNonQuery(conString, "DELETE FROM LocationMaster WHERE LocationID IN (95, 96, 97); DELETE FROM SaleHeader WHERE SerialNumber BETWEEN 9401 AND 9406; " &
+            "DELETE FROM SaleDetail WHERE SerialNumber BETWEEN 9401 AND 9406; INSERT INTO LocationMaster (LocationID, LocationName) VALUES (95, 'Church Street'), (96, 'MG Road'), (97, 'Airport'); " &
+            "INSERT INTO SaleHeader (SerialNumber, VoucherDate, VchNumber, LocationID, BillAmount) VALUES (9401.0095, '2026-06-05', 1, 95, 170), (9402.0095, '2026-06-06', 2, 95, 60), " &
+            "(9403.0096, '2026-06-07', 3, 96, 150), (9404.0097, '2026-06-07', 4, 97, 60), (9405.0095, '2026-05-31', 5, 95, 60); " &
+            "INSERT INTO SaleDetail (SerialNumber, SrlNo, SaleType, ProductID, Quantity, FinalSaleAmount) VALUES (9401.0095, 1, 1, 'PV1', 2, 120), (9401.0095, 2, 5, 'PV2', 1, 50), " &
+            "(9402.0095, 1, 1, 'PV1', 1, 60), (9403.0096, 1, 1, 'PV2', 3, 150), (9404.0097, 1, 1, 'PV1', 1, 60), (9405.0095, 1, 1, 'PV1', 1, 60)")
+        ' June at locations 95 and 96: the sale report (its text twin's rows: sale type 5 sells no quantity), and the day end by product
+        Assert.Equal({"Church Street: Masala Tea 3 180, Veg Sandwich 0 50", "MG Road: Veg Sandwich 3 150"},
+                     Tree(Designed(64, "", locations:="95~96~").Tables(0), "LocationName", {"EmailReport1"}, "ProductName", "Quantity", "SaleAmt"))
+        Assert.Equal({"Church Street: Masala Tea 2 3 180, Veg Sandwich 1 1 50", "MG Road: Veg Sandwich 1 3 150"},
+                     Tree(Designed(68, "", locations:="95~96~").Tables(0), "LocationName", {"EmailReport1"}, "ProductName", "Bills", "Quantity", "Amount"))
+    End Sub
+
+    <Fact>
+    Public Sub ReservationLabelsPrintTheirInvoiceAndDueServiceKeepsReservedOrderLinesApart()
+        clsDataAccess.ExecuteNonQuery(conString, "DELETE FROM RoomReservationDetail WHERE ReservationID IN ('R7', 'R8', 'R9'); DELETE FROM RoomMaster WHERE RoomID IN (71, 81); " &
+            "DELETE FROM SaleHeader WHERE SerialNumber BETWEEN 9501 AND 9506; DELETE FROM SaleDetail WHERE SerialNumber BETWEEN 9501 AND 9506; " &
+            "DELETE FROM SaleOrderHeader WHERE SerialNumber BETWEEN 9501 AND 9506; DELETE FROM SaleOrderDetail WHERE SerialNumber BETWEEN 9501 AND 9506; " &
+            "DELETE FROM CustomerDetail WHERE CustomerID = 'PVS1'; INSERT INTO CustomerDetail (CustomerID, CustomerName) VALUES ('PVS1', 'Neha'); " &
+            "INSERT INTO RoomReservationDetail (ReservationID, RoomID) VALUES ('R7', 71), ('R8', 81), ('R9', 71); INSERT INTO RoomMaster (RoomID, PrintName) VALUES (71, 'Room 71'), (81, 'Room 81'); " &
+            "INSERT INTO SaleHeader (SerialNumber, VoucherDate, VchNumber, ReservationID, CustomerID, BillReference) VALUES (9501.0001, '2026-06-01', 1, 'R7', '', ''), " &
+            "(9502.0001, '2026-06-02', 2, 'R8', '', ''), (9503.0001, '2026-06-02', 3, 'R9', '', ''), (9504.0001, '2026-06-03', 4, '', 'PVS1', '9505.0001'), (9506.0001, '2026-06-01', 6, '', 'PVS1', ''); " &
+            "INSERT INTO SaleDetail (SerialNumber, SrlNo, ProductID, Quantity, FinalSaleAmount) VALUES (9501.0001, 1, 'PV1', 2, 120), (9502.0001, 1, 'PV2', 1, 50), (9503.0001, 1, 'PV1', 1, 60), " &
+            "(9504.0001, 1, 'PV1', 1, 60), (9506.0001, 1, 'PV2', 1, 50); " &
+            "INSERT INTO SaleOrderHeader (SerialNumber, VoucherDate, VchNumber, CustomerID) VALUES (9501.0001, '2026-06-01', 1, 'PVS1'), (9505.0001, '2026-06-02', 5, 'PVS1'); " &
+            "INSERT INTO SaleOrderDetail (SerialNumber, SrlNo, ProductID, ProductChildID, Quantity) VALUES (9501.0001, 1, 'PV1', 'PV1-07', 1), (9501.0001, 2, 'PV2', NULL, 2), (9505.0001, 1, 'PV1', '', 1)")
+        ' The label print of R7 and R8 prints their invoice next: each reservation's bills, each bill's lines.
+        Assert.Empty(Preview(75, EmailAttachmentType.CSV, serial:="0", layout:="Standard.repx", ids:="R7, R8", printInvoice:=True))
+        Dim invoice = CType(printer.XRPreview.DataSource, DataSet)
+        Assert.Equal({"R7: 1", "R8: 2"}, Tree(invoice.Tables(0), "ReservationID", {"ResHeaderDetail"}, "VchNumber"))
+        Assert.Equal({"9501.0001: Masala Tea 2 120", "9502.0001: Veg Sandwich 1 50"}, Tree(invoice.Tables(1), "GroupOn", {"ResSubDetail"}, "ProductName", "Quantity", "FinalSaleAmount"))
+        ' Order 9505 is billed by 9504, the customer's latest bill.
+        Assert.Equal({"PVS1: Veg Sandwich 2 | Masala Tea 1 | Masala Tea 1"},
+                     Tree(Designed(78, "PVS1").Tables(0), "CustomerID", {"Pending_Order_UnReserved", "Pending_Order_Reserved", "Last_Done_Services"}, "ProductName", "Quantity"))
+    End Sub
+
+    <Fact>
+    Public Sub PaySlipsShowEachEmployeesDaysEarningsAndDeductions()
+        clsDataAccess.ExecuteNonQuery(conString, "DELETE FROM EmployeeMaster WHERE EmpID IN ('E1', 'E2', 'E3'); DELETE FROM EmployeeAttendance WHERE EmpID IN ('E1', 'E2', 'E3'); " &
+            "DELETE FROM EmployeePay WHERE EmpID IN ('E1', 'E2', 'E3'); INSERT INTO EmployeeMaster (EmpID, EmpName) VALUES ('E1', 'Asha'), ('E2', 'Bala'), ('E3', 'Not Listed'); " &
+            "INSERT INTO EmployeeAttendance (EmpID, AttendanceDate) VALUES ('E1', '2026-06-01'), ('E1', '2026-06-02'), ('E1', '2026-05-30'), ('E2', '2026-06-01'), ('E3', '2026-06-01'); " &
+            "INSERT INTO EmployeePay (EmpID, PayDate, PayTypeID, PayName, Amount) VALUES ('E1', '2026-06-30', 461, 'Basic', 10000), ('E1', '2026-06-30', 461, 'HRA', 2000), " &
+            "('E1', '2026-06-30', 463, 'PF', 1200), ('E1', '2026-06-30', 462, 'Advance', 500), ('E1', '2026-06-30', 464, 'Employer PF', 1200), ('E1', '2026-05-31', 461, 'Basic', 9000), " &
+            "('E2', '2026-06-30', 461, 'Basic', 8000), ('E3', '2026-06-30', 461, 'Basic', 7000)")
+        ' June: days attended, earnings, then deductions (statutory ones too, not the employer's share)
+        Dim employees = Designed(56, "E1, E2").Tables("Employee")
+        Assert.Equal({"Asha: Basic 10000, HRA 2000 | Advance 500, PF 1200", "Bala: Basic 8000 | "}, Tree(employees, "EmpName", {"Earning", "Deduction"}, "PayName", "Amount"))
+        Assert.Equal({2, 1}, employees.Rows.Cast(Of DataRow).Select(Function(e) e.GetChildRows("Attendance").Length))
     End Sub
 
     Private Function IsPrinted() As Integer

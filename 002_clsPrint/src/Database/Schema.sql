@@ -1345,3 +1345,26 @@ CREATE TABLE InboxData (
     InboxXML nvarchar(max)
 )
 GO
+
+-- Employees, their attendance (a row a day attended) and their pay lines by date; PayTypeID is
+-- mdlStandard's OptionResult: Earnings 461, Deductions 462, Statutory_Deduction 463. Job 17: GetPreviewQuery (pay slip)
+CREATE TABLE EmployeeMaster (
+    EmpID nvarchar(20) NOT NULL,
+    EmpName nvarchar(100)
+)
+GO
+
+CREATE TABLE EmployeeAttendance (
+    EmpID nvarchar(20) NOT NULL,
+    AttendanceDate datetime
+)
+GO
+
+CREATE TABLE EmployeePay (
+    EmpID nvarchar(20) NOT NULL,
+    PayDate datetime,
+    PayTypeID int,
+    PayName nvarchar(100),
+    Amount numeric(18,3)
+)
+GO
