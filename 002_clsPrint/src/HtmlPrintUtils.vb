@@ -60,6 +60,7 @@ Public Class HtmlPrintUtils
             Me.actualSetup = CType(PageSetup.GetSetup(oKey), PageSetup)
             Dim desiredSetup As PageSetup = PageSetup.GetClearSetup(Me.shrinkToFit)
             desiredSetup.SetupKey(oKey)
+            oKey.Close()
         End Sub
 
         ''' <summary>
@@ -69,6 +70,7 @@ Public Class HtmlPrintUtils
             Dim aKey As String = "Software\Microsoft\Internet Explorer\PageSetup"
             Dim oKey As RegistryKey = Registry.CurrentUser.OpenSubKey(aKey, True)
             Me.actualSetup.SetupKey(oKey)
+            oKey.Close()
         End Sub
 
         ''' <summary>
