@@ -170,7 +170,11 @@ Public Class Opos2Html
                 ' encodes and prints 12345. The whole line becomes this one div.
                 If line.StartsWith(OPOS_BarcodeCommand) Then
                     index = line.IndexOf("{A")
-                    OposCommnadText = line.Substring(index + 2)
+                    If index >= 0 Then
+                        OposCommnadText = line.Substring(index + 2)
+                    Else
+                        OposCommnadText = line.Substring(OPOS_BarcodeCommand.Length)
+                    End If
                     index += OposCommnadText.Length
                     Return "<div class=""text-center "" ><br /><img src=""data:image/png;base64," + Convert.ToBase64String(BarcodeUtils.getBarCode128Horizontal(OposCommnadText.Trim())) + """ max-width=""100%"" height=""90px"" style=""margin-bottom:5px"" /><br><span class=""" + GetCssClass(Opos2Html.Font.Normal) + """ >" + OposCommnadText + "</span> </div>" & IIf(needCut, HTML_Base_End & "&&", "")
                 End If
