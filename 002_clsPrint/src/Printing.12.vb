@@ -42,6 +42,8 @@ Partial Public Class Printing
 
         If strIPP <> "" Then
             strValue = strIPP.Split(","c)
+        Else
+            Return strPlutus
         End If
         Dim doc As XElement = XElement.Load(Application.StartupPath & "\FR6.CreditCard.xml")
         Dim ab = From n In doc.Elements("Plutus") Select n
