@@ -28,8 +28,10 @@ Partial Public Class Printing
             End If
             If ds.Tables(0).Rows(0).Item("Cu_StreetName").ToString <> "" And ds.Tables(0).Rows(0).Item("Cu_StreetName").ToString <> "[None]" Then
                 ' Joins number and name on one line, as "12/ Main Road". When the name is skipped,
-                ' the number gets no line break and runs straight into the next text.
+                ' the number stands on its own line.
                 strStreet = strStreet & IIf(strStreet.Length > 0, "/ ", "") & ds.Tables(0).Rows(0).Item("Cu_StreetName").ToString & vbNewLine
+            ElseIf strStreet <> "" Then
+                strStreet = strStreet & vbNewLine
             End If
             If ds.Tables(0).Rows(0).Item("Cu_LocalityName").ToString <> "" And ds.Tables(0).Rows(0).Item("Cu_LocalityName").ToString <> "[None]" Then
                 strStreet = strStreet + ds.Tables(0).Rows(0).Item("Cu_LocalityName").ToString & vbNewLine
