@@ -195,9 +195,9 @@ Partial Public Class Printing
         strTempFootWear = ""
 
         strWhere = ""
-        strHeadLine = New String("-"c, iCol)
         ' At the 17-column floor, non-condensed widths are Amt 4, Qty 3 and Item 8.
         If iCol < 17 Then iCol = 17
+        strHeadLine = New String("-"c, iCol)
         Dim _VoucherNumber As Double
 
         Try
@@ -262,7 +262,7 @@ Partial Public Class Printing
 
                 strTempFootWear = strTempFootWear & AssignCmd(Command.None, True, False) & "Name: " & tblOrderHeads.Rows(intPrint).Item("CustomerName")
 
-                If tblOrderHeads.Rows(intPrint).Item("Mobile") <> "" Then
+                If tblOrderHeads.Rows(intPrint).Item("Mobile").ToString <> "" Then
                     strTempFootWear = strTempFootWear & "(" & tblOrderHeads.Rows(intPrint).Item("Mobile") & ")"
                 End If
 
