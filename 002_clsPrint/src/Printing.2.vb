@@ -370,6 +370,8 @@ Partial Public Class Printing
             temp = "#0.00"
         ElseIf decimalkot = 116 Then
             temp = "#0.000"
+        Else
+            temp = "#0"
         End If
         HashTableAddOrUpdate4Print(Printing.Key.FormatKOTQty, temp)
 
