@@ -113,8 +113,8 @@ Partial Public Class Printing
 		If bolRemoveLastSeprator Then
 			lngposStart = InStrRev(strTemp, ",")
 			lngposEnd = Len(strTemp)
-			If lngposStart > 0 Then
-				strTemp = Left(strTemp, Len(strTemp) - (lngposStart - 1))
+			If lngposStart > 0 And lngposStart = lngposEnd Then
+				strTemp = Left(strTemp, lngposStart - 1)
 			End If
 		End If
         Return strTemp
@@ -148,6 +148,7 @@ Partial Public Class Printing
         Dim rowsDevice As DataRow()
         Dim deviceID As Integer
 
+        strTempCashDrawerName = ""
         Try
 
             ' Quotes are doubled so the name can sit inside the DataTable filter literal.
@@ -173,7 +174,7 @@ Partial Public Class Printing
                 rsData = clsDataAccess.ExecuteDataSet(strConString, strSql, 600, False, False)
             End If
 
-            ' On failure strTempCashDrawerName is not cleared, so the name resolved by an earlier
+            ' strTempCashDrawerName is cleared first, so on failure no name from an earlier
             ' call stays in use.
             If rsData.Tables(0).Rows.Count > 0 Then
                 strTempCashDrawerName = rsData.Tables(0).Rows(0)("OPOSName")
@@ -208,7 +209,7 @@ Partial Public Class Printing
                     ' The drawer stays open and claimed between calls, and Claim waits at most 100
                     ' ms.
                     If CashDrawer.Claimed = False Then
-                        CashDrawer.Open()
+                        If CashDrawer.State = ControlState.Closed Then CashDrawer.Open()
                         CashDrawer.Claim(100)
                     End If
                     CashDrawer.DeviceEnabled = True
@@ -217,9 +218,11 @@ Partial Public Class Printing
                 End If
             Catch ex As Exception
 
-                ' Other exceptions are swallowed without being logged.
+                ' Other exceptions are logged as errors.
                 If ex.Message.Contains("Failed to set property DeviceEnabled") Then
                     log4net1.logger.Log(My.Resources.clsPrint.ErrorCashDrawer & " " & ex.Message, LogType.Message)
+                Else
+                    log4net1.logger.Log(My.Resources.clsPrint.ErrorCashDrawer & " " & ex.Message, LogType.Errors)
                 End If
             End Try
         End If

@@ -10,6 +10,11 @@ Namespace Microsoft.PointOfService
         Public Const CashDrawer As String = "CashDrawer"
     End Class
 
+    Public Enum ControlState
+        Closed
+        Idle
+    End Enum
+
     Public Class DeviceInfo
         Public ReadOnly Property Type As String
         Public ReadOnly Property LogicalName As String
@@ -57,6 +62,12 @@ Namespace Microsoft.PointOfService
         End Sub
 
         Public ReadOnly Property Claimed As Boolean
+
+        Public ReadOnly Property State As ControlState
+            Get
+                Return If(isOpen, ControlState.Idle, ControlState.Closed)
+            End Get
+        End Property
 
         Public Sub Open()
             Log("Open")
