@@ -146,7 +146,7 @@ Partial Public Class Printing
                         ' The user name sits on the left and "Production" on the right, padded to
                         ' ColCount. With 40 columns and a 3-character name, the padding is 40 -
                         ' (10 + 3 + 10) = 17 spaces.
-                        strTempHeader = strTempHeader & AssignCmd(Command.Normal, False, False) & AssignCmd(Command.Left, True, False) & "Order By: " & .Rows(loop1).Item("UserName").ToString & Space(ColCount - ("Order By: ".Length + .Rows(loop1).Item("UserName").ToString.Length + "Production".Length)) & "Production" & vbCrLf
+                        strTempHeader = strTempHeader & AssignCmd(Command.Normal, False, False) & AssignCmd(Command.Left, True, False) & "Order By: " & .Rows(loop1).Item("UserName").ToString & Space(Math.Max(0, ColCount - ("Order By: ".Length + .Rows(loop1).Item("UserName").ToString.Length + "Production".Length))) & "Production" & vbCrLf
 
                         If CInt(Val(GetOptionData(POSPrintOption, OptionID.PrintStation, False))) = 1 Then
                             ' The station is always taken from the first row of the result,
@@ -157,7 +157,7 @@ Partial Public Class Printing
                         If iPrintKOTDateTime = YesNo.Yes Or iPrintKOTDateTime = 1 Then
                             ' The date is left-aligned and the time right-aligned on one line,
                             ' padded the same way as the order line.
-                            strTempHeader = strTempHeader & AssignCmd(Command.Normal, False, False) & AssignCmd(Command.Left, True, False) & CultureDate(CStr(.Rows(loop1).Item("KOTDate"))).ToString(MainDateDisplayFormat).ToString & Space(ColCount - (CultureDate(CStr(.Rows(loop1).Item("KOTDate"))).ToString(MainDateDisplayFormat).Length + CultureDate(CStr(.Rows(loop1).Item("KOTTime"))).ToString(MainTimeDisplayFormat).Length)) & CultureDate(CStr(.Rows(loop1).Item("KOTTime"))).ToString(MainTimeDisplayFormat) & vbCrLf
+                            strTempHeader = strTempHeader & AssignCmd(Command.Normal, False, False) & AssignCmd(Command.Left, True, False) & CultureDate(CStr(.Rows(loop1).Item("KOTDate"))).ToString(MainDateDisplayFormat).ToString & Space(Math.Max(0, ColCount - (CultureDate(CStr(.Rows(loop1).Item("KOTDate"))).ToString(MainDateDisplayFormat).Length + CultureDate(CStr(.Rows(loop1).Item("KOTTime"))).ToString(MainTimeDisplayFormat).Length))) & CultureDate(CStr(.Rows(loop1).Item("KOTTime"))).ToString(MainTimeDisplayFormat) & vbCrLf
                         End If
 
                         strTempHeader = strTempHeader & AssignCmd(Command.None, True, False) & repstr
@@ -172,8 +172,8 @@ Partial Public Class Printing
                         ' Each pass of this loop builds and sends one slip for the current
                         ' printer.
                         Do While loop1 <= .Rows.Count - 1 AndAlso iPrinterID = CInt(.Rows(loop1).Item("PrinterID"))
-                            ' This appends to Me.strTemp, which is emptied only at the start and
-                            ' after a slip is sent successfully.
+                            ' This appends to Me.strTemp, which is emptied at the start and
+                            ' after each slip is sent.
                             strTemp = Me.strTemp & AssignCmd(Command.Center, False, False) & AssignCmd(Command.Bold, False, True) & "Production# " & CStr(.Rows(loop1)("VchNumber")) & vbCrLf & AssignCmd(Command.Normal, False, False) & AssignCmd(Command.Left, True, False) & repstr & vbCrLf
                             strTemp = strTemp & AssignCmd(Command.None, True, False) & strTempHeader & vbCrLf
                             StrGroupingOn = .Rows(loop1).Item("Group").ToString
@@ -260,6 +260,7 @@ Partial Public Class Printing
                                         MakePrintingFile(StationName, strTemp, strTempPrinterName, CInt(dblSerial), "K" & PrinterCount, 0, "", "", Nothing, iReturnType, strReturnString)
                                     End If
                                 End If
+                                strTemp = ""
                             Else
                                 If Val(GetOptionData(VoucherOption, OptionID.PrintKOTLocal, False)) = 1 Or Val(GetOptionData(VoucherOption, OptionID.PrintKOTLocal, False)) = YesNo.Yes Then
                                     ' After a successful kitchen print, the local copy is also
