@@ -48,7 +48,7 @@ Partial Public Class Printing
         Dim strWHD_Sale As String
         ' Single quotes are doubled because both values are pasted into quoted SQL literals.
         Dim strCardIDSql As String = Replace(CardID, "'", "''")
-        Dim strFromDateSql As String = Replace(strFromDate, "'", "''")
+        Dim strFromDateSql As String = Replace(Format(CultureDate(strFromDate), "MM/dd/yyyy HH:mm"), "'", "''")
 
         'Start - HashTable
         UpdateHashTable()
@@ -81,7 +81,7 @@ Partial Public Class Printing
                             "FROM (SELECT (CASE WHEN VoucherDate <= '" & strFromDateSql & "' THEN '' ELSE VchNumber END) AS VchNumber, " &
                             "(CASE WHEN VoucherDate <= '" & strFromDateSql & "' THEN '' ELSE ChkVchNumber END) AS ChkVchNumber, " &
                             "(CASE WHEN VoucherDate <= '" & strFromDateSql & "' THEN '" & strFromDateSql & "' ELSE VoucherDate END) AS VoucherDate, " &
-                            "Amount, (CASE WHEN VoucherDate <= '" & strFromDateSql & "' THEN 'Opening' ELSE FormatType END) AS FormatType, (CASE WHEN VoucherDate <= '" & strFromDateSql & "' THEN '' ELSE MOPName END) AS MOPName, " &
+                            "(CASE WHEN VoucherDate <= '" & strFromDateSql & "' AND PrintName <> MIN(PrintName) OVER (PARTITION BY ChkVchNumber, FormatType) THEN 0 ELSE Amount END) AS Amount, (CASE WHEN VoucherDate <= '" & strFromDateSql & "' THEN 'Opening' ELSE FormatType END) AS FormatType, (CASE WHEN VoucherDate <= '" & strFromDateSql & "' THEN '' ELSE MOPName END) AS MOPName, " &
                             "ExchangeAmount, ExchangeRate, CurrencySymbol, BillAmount, (CASE WHEN VoucherDate <= '" & strFromDateSql & "' THEN '' ELSE PrintName END) AS PrintName, " &
                             "(CASE WHEN VoucherDate <= '" & strFromDateSql & "' " &
                             "THEN 0 ELSE Quantity END) AS Quantity, (CASE WHEN VoucherDate <= '" & strFromDateSql & "' THEN 0 ELSE ItemValue END) AS ItemValue, " &
@@ -247,7 +247,7 @@ Detail:
                     ' Summary mode prints one line per ChkVchNumber. Later rows of the same
                     ' voucher are skipped, so only the first row's date and amount are shown.
                     While i <= dsData.Tables(0).Rows.Count - 1
-                        If (strChkVchNumber = .Rows(i).Item("ChkVchNumber").ToString) Then
+                        If (j > 0 AndAlso strChkVchNumber = .Rows(i).Item("ChkVchNumber").ToString) Then
                             i += 1
                         Else
                             j += 1

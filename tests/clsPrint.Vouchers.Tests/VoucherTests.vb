@@ -96,6 +96,8 @@ Public Class VoucherTests
         Assert.Contains("Sale# S/12", detail)
         Assert.Contains("200.00 Boots", detail)
         Assert.Contains("50.00 Belt", detail)
+        ' From 5 March the top-ups and the two-item sale fold into one opening row, the sale's payment counted once.
+        Assert.Contains("1250.00 Openi", p.CreateCustStatement(con, "CARD61", False, iCardSerial:=1, strFromDate:="2026-03-05"))
     End Sub
 
     <Fact>
