@@ -165,6 +165,8 @@ Partial Public Class Printing
                         strFields = "ISNULL(PCD.MRP, 0)"
                     Case CInt(OptionID.Y_Zero_N)
                         strFields = "0"
+                    Case Else
+                        strFields = "0"
                 End Select
 
                 strPrint = "SELECT SM10.StationName AS VchStationName, L.CompanyName AS Comp_Name, " & _
@@ -542,8 +544,8 @@ Partial Public Class Printing
                 End If
 
                 If Len(strTempString) > iProductNameColumn Then
-                    strTempString = strTempString & vbCrLf & PadCharacter("", iSrlNumberColumn, " ", FillDirection.FillAtLeft, FillDirection.FillAtRight) & " "
-                    strTempString = strTempString & PadCharacter("", iProductNameColumn, " ", FillDirection.FillAtRight, FillDirection.FillAtRight) & " "
+                    strTempString = strTempString & vbCrLf & PadCharacter("", iSrlNumberColumn, " ", FillDirection.FillAtLeft, FillDirection.FillAtRight) & IIf(iSrlNumberColumn = 0, "", " ")
+                    strTempString = strTempString & PadCharacter("", iProductNameColumn, " ", FillDirection.FillAtRight, FillDirection.FillAtRight)
                 End If
             End If
 
@@ -831,7 +833,7 @@ Partial Public Class Printing
                         ' The same right alignment is used here: the label, then spaces up to iCol
                         ' - iAmountColumn, then the amount.
                         strPrinting &= .Rows(i).Item("AccountName") & _
-                                        Space(iCol - (.Rows(i).Item("AccountName").Length + iAmountColumn)) & _
+                                        Space(Math.Max(0, iCol - (.Rows(i).Item("AccountName").Length + iAmountColumn))) & _
                             PadCharacter(Format(.Rows(i).Item("TaxAmount"), CStr(HashTable4Print(Key.FormatAmount))), iAmountColumn, " ", FillDirection.FillAtLeft, FillDirection.FillAtRight) & vbCrLf
                     Next
                 End With
@@ -859,17 +861,16 @@ Partial Public Class Printing
                 With DSVAT.Tables(0)
                     For i = 0 To .Rows.Count - 1
                         strPrinting &= .Rows(i).Item("ChargesName") & _
-                                        Space(iCol - (.Rows(i).Item("ChargesName").Length + iAmountColumn)) & _
+                                        Space(Math.Max(0, iCol - (.Rows(i).Item("ChargesName").Length + iAmountColumn))) & _
                                         PadCharacter(Format(.Rows(i).Item("Amount"), CStr(HashTable4Print(Key.FormatAmount))), iAmountColumn, " ", FillDirection.FillAtLeft, FillDirection.FillAtRight) & vbCrLf
                     Next
-                    ' The round-off line sits inside the charges block, so it is printed only when
-                    ' the voucher has at least one charges row. A voucher with round-off but no
-                    ' charges shows no round-off line.
-                    If dsBillDetail.Tables(0).Rows(0).Item("RoundOffAmt") <> 0 Then
-                        strPrinting = strPrinting & "RoundOff: " & Space(iCol - (9 + iAmountColumn)) & _
-                                    PadCharacter(Format(dsBillDetail.Tables(0).Rows(0).Item("RoundOffAmt"), CStr(HashTable4Print(Key.FormatAmount))), iAmountColumn, " ", FillDirection.FillAtLeft, FillDirection.FillAtRight) & vbCrLf
-                    End If
                 End With
+            End If
+            ' The round-off line follows the charges rows and is printed whenever the voucher
+            ' has a non-zero round-off amount, with or without charges rows.
+            If dsBillDetail.Tables(0).Rows(0).Item("RoundOffAmt") <> 0 Then
+                strPrinting = strPrinting & "RoundOff: " & Space(iCol - (10 + iAmountColumn)) & _
+                            PadCharacter(Format(dsBillDetail.Tables(0).Rows(0).Item("RoundOffAmt"), CStr(HashTable4Print(Key.FormatAmount))), iAmountColumn, " ", FillDirection.FillAtLeft, FillDirection.FillAtRight) & vbCrLf
             End If
             strPrinting = strPrinting & AssignCmd(Command.Normal, True, False) & HashTable4Print(Key.Line) + vbCrLf
             ' The total printed here is the stored BillAmount from the header, not the dblValue
