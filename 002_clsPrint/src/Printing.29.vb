@@ -718,15 +718,13 @@ Partial Public Class Printing
                 Next
 
                 For iRow = 0 To dsPrintDetail.Tables(4).Rows.Count - 1
-                    If bRemoveLineWithZero = False Then
-                        If CDbl(dsPrintDetail.Tables(4).Rows(iRow).Item("Amount")) = 0 Then
+                    If bRemoveLineWithZero = False OrElse CDbl(dsPrintDetail.Tables(4).Rows(iRow).Item("Amount")) <> 0 Then
 
                             strOtherReturn = strOtherReturn & PadCharacter(dsPrintDetail.Tables(4).Rows(iRow).Item("ChargesName").ToString, lSpace, " ", FillDirection.FillAtRight, FillDirection.FillAtRight)
                             strOtherReturn = strOtherReturn + PadCharacter(Format(CDbl(dsPrintDetail.Tables(4).Rows(iRow).Item("Amount")), strQTYFormat), _
                                                                        SpaceBWColumn, " ", FillDirection.FillAtLeft, FillDirection.FillAtRight)
                             strOtherReturn = strOtherReturn + PadCharacter("", SpaceBWColumnBreakDown, " ", FillDirection.FillAtLeft, FillDirection.FillAtRight)
                             strOtherReturn = strOtherReturn + vbCrLf
-                        End If
 
                     End If
 

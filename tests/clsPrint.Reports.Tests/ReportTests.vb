@@ -82,13 +82,15 @@ Public Class ReportTests
 
     <Fact>
     Public Sub XAndZReportsBalanceTheBatch()
+        TestDb.Exec("UPDATE SaleHeader SET VoucherID = 931 WHERE SerialNumber = 9311.0931; DELETE FROM ChargesMaster WHERE ChargesID = 931; DELETE FROM ChargesDetail WHERE SerialNumber = 9311.0931;" &
+            " INSERT INTO ChargesMaster VALUES (931, 'Svc Charge'); INSERT INTO ChargesDetail (SerialNumber, VoucherID, ChargesID, ChargesType, ChargesAmount) VALUES (9311.0931, 931, 931, 0, 9.5)")
         Dim where = CreateLocationWhereCondition("CreateLocationId", Loc) & " AND H.BatchID IN ('B931')"
         For Each kind In {"x", "z", "r"}
             Dim text = Spooled(If(kind = "x", "CDX", "CDZ") & User, Sub() printer.XANDZReportPrint(con, where, Station, "dd/MM/yyyy", "HH:mm", 0, 2, 0, kind, Day, Loc, 931,
                 "'B931'", User, "'932'", True, True, True, False, If(kind = "x", "Open", "Close"), Loc, 0, "", True))
             Assert.Contains(If(kind = "x", "X REPORT", If(kind = "z", "Z REPORT", "*** Re Printed ***  Z REPORT")), text)
             Shows(text, "Cash|200.00", "Cash|75.50", "Rpt Card|60.00", "Cash|270.00", "Cash|-5.50", "Opening Total|200.00", "Sales|155.50", "Returns|20.00",
-                  "Total|335.50", "Closing Total|330.00", "Over/Short|-5.50", "Total Tendered|80.00", "Total Change|4.50", "Cost Of Goods|62.00", "Rpt Dept|135.50")
+                  "Total|335.50", "Closing Total|330.00", "Over/Short|-5.50", "Total Tendered|80.00", "Total Change|4.50", "Cost Of Goods|62.00", "Rpt Dept|135.50", "Svc Charge|9.50")
         Next
     End Sub
 
