@@ -298,9 +298,9 @@ Partial Public Class Printing
                 End If
             Else
                 If x > 10755 Then
-                    FgGrid.PrintGrid(" ", PrintGridFlags.ShowPreviewDialog Or PrintGridFlags.ShowPrintDialog, String.Empty, String.Empty)
+                    FgGrid.PrintGrid(" ", PrintGridFlags.None, String.Empty, String.Empty)
                 Else
-                    FgGrid.PrintGrid(" ", C1.Win.C1FlexGrid.PrintGridFlags.ShowPreviewDialog Or C1.Win.C1FlexGrid.PrintGridFlags.ShowPrintDialog, String.Empty, String.Empty)
+                    FgGrid.PrintGrid(" ", C1.Win.C1FlexGrid.PrintGridFlags.None, String.Empty, String.Empty)
                 End If
             End If
         Else
@@ -335,9 +335,9 @@ Partial Public Class Printing
                 End If
             Else
                 If x > 10755 Then
-                    FgGrid.PrintGrid(" ", PrintGridFlags.ShowPreviewDialog Or PrintGridFlags.ShowPrintDialog, String.Empty, String.Empty)
+                    FgGrid.PrintGrid(" ", PrintGridFlags.None, String.Empty, String.Empty)
                 Else
-                    FgGrid.PrintGrid(" ", C1.Win.C1FlexGrid.PrintGridFlags.ShowPreviewDialog Or C1.Win.C1FlexGrid.PrintGridFlags.ShowPrintDialog, String.Empty, String.Empty)
+                    FgGrid.PrintGrid(" ", C1.Win.C1FlexGrid.PrintGridFlags.None, String.Empty, String.Empty)
                 End If
             End If
 
