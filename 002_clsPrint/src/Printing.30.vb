@@ -117,8 +117,9 @@ Partial Public Class Printing
                             ' object)
                             sw.Close()
 
-                            MakePrintingFileLocal = True
+                            If RCount = 0 Then MakePrintingFileLocal = True
                         Catch ex As Exception
+                            log4net1.logger.Log(ex.Message, LogType.Message)
                             MakePrintingFileLocal = False
                         End Try
                     Next
@@ -269,7 +270,7 @@ Partial Public Class Printing
         Me.InitializeCashDrawer()
         Try
             If CashDrawer.Claimed = False Then
-                CashDrawer.Open()
+                If CashDrawer.State = Microsoft.PointOfService.ControlState.Closed Then CashDrawer.Open()
                 CashDrawer.Claim(100)
             End If
             CashDrawer.DeviceEnabled = True
@@ -278,6 +279,8 @@ Partial Public Class Printing
         Catch ex As Exception
             If (ex.Message.Contains("Failed to set property DeviceEnabled")) Then
                 log4net1.logger.Log(My.Resources.clsPrint.ErrorCashDrawer + " " + ex.Message, LogType.Message)
+            Else
+                log4net1.logger.Log(My.Resources.clsPrint.ErrorCashDrawer + " " + ex.Message, LogType.Errors)
             End If
         End Try
     End Sub
