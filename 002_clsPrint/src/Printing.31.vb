@@ -202,7 +202,7 @@ Partial Public Class Printing
             If ds.Tables(0).Rows.Count <= 0 Then Exit Sub
 
             ' A station whose barcode printer has an empty FileName prints nothing.
-            If ds.Tables(1).Rows(0)("FileName") <> "" Then
+            If ds.Tables(1).Rows.Count > 0 AndAlso ds.Tables(1).Rows(0)("FileName") <> "" Then
                 strBarcodeFileName = ds.Tables(1).Rows(0)("FileName")
                 i = 0
                 ' One row of this table is one printed label. It has ten Modifier slots and ten FQ
@@ -394,6 +394,7 @@ Partial Public Class Printing
                                         ' sale type fills the FQ slots. The two kinds are numbered
                                         ' separately, each starting at 1.
                                         If ds.Tables(0).Rows(i)("SaleType") = 5 Then
+                                            If dtBarcodePrint.Columns.Contains("Modifier" & Count) Then
                                             drPrint("Modifier" & Count) = ds.Tables(0).Rows(i)("ProductName")
                                             ' Add-on quantities are shown per label. When the item
                                             ' prints one label per unit, the add-on quantity is
@@ -401,10 +402,13 @@ Partial Public Class Printing
                                             ' give 2 on each of the two labels. With OnItem the
                                             ' single label keeps the full 4.
                                             drPrint("ModifierQty" & Count) = ds.Tables(0).Rows(i)("Quantity") / IIf(ds.Tables(0).Rows(j)("PrintTag") = OptionResult.OnItem, 1, ds.Tables(0).Rows(j)("Quantity"))
+                                            End If
                                             Count = Count + 1
                                         Else
+                                            If dtBarcodePrint.Columns.Contains("FQ" & ModCount) Then
                                             drPrint("FQ" & ModCount) = ds.Tables(0).Rows(i)("ProductName")
                                             drPrint("FQQty" & ModCount) = ds.Tables(0).Rows(i)("Quantity") / IIf(ds.Tables(0).Rows(j)("PrintTag") = OptionResult.OnItem, 1, ds.Tables(0).Rows(j)("Quantity"))
+                                            End If
                                             ModCount += 1
                                         End If
                                     End If
