@@ -13,10 +13,10 @@ Partial Public Class Printing
 
         ' An empty first table returns False without any message.
         If dataset.Tables(0).Rows.Count = 0 Then Return False
-        ' With no server location, a message is shown and True is returned, although nothing
+        ' With no server location, a message is shown and False is returned, as nothing
         ' is printed.
         If ServerLocation Is Nothing = True Then
-            PrintKOTItems = True
+            PrintKOTItems = False
             DisplayMessage(My.Resources.clsPrint.SyveRioGenerated, "", My.Resources.clsPrint.InvalidPath, MessageBoxType.fusExitOnly, "", True, 0, MessageFocusButton.fus1stButton)
             Exit Function
         End If
