@@ -116,9 +116,9 @@ Partial Public Class Printing
             strTempFootWear = strTempFootWear & vbCrLf & AssignCmd(Command.Center, False, False) & AssignCmd(Command.Bold, False, True) & "Service Ticket" & vbCrLf & vbCrLf
             strTempFootWear = strTempFootWear & AssignCmd(Command.Normal, False, False) & AssignCmd(Command.Left, True, False) & strHeadLine & vbCrLf
             ' Date goes at the left and time at the right edge. With iCol 40, a 10-character date
-            ' and an 8-character time, 22 spaces go between. If both are longer than iCol, Space
-            ' throws and the catch below reports it.
-            strTempFootWear = strTempFootWear & AssignCmd(Command.Normal, True, False) & Format(Date.Now, HashTable4Print(Key.FormatDate)) & Space(iCol - (Format(Date.Now, HashTable4Print(Key.FormatDate)).Length + Format(Date.Now, HashTable4Print(Key.FormatTime)).Length)) & Format(Date.Now, HashTable4Print(Key.FormatTime)) & vbCrLf
+            ' and an 8-character time, 22 spaces go between. If both are longer than iCol, no gap
+            ' is left between them.
+            strTempFootWear = strTempFootWear & AssignCmd(Command.Normal, True, False) & Format(Date.Now, HashTable4Print(Key.FormatDate)) & Space(Math.Max(0, iCol - (Format(Date.Now, HashTable4Print(Key.FormatDate)).Length + Format(Date.Now, HashTable4Print(Key.FormatTime)).Length))) & Format(Date.Now, HashTable4Print(Key.FormatTime)) & vbCrLf
             strTempFootWear = strTempFootWear & strHeadLine & vbCrLf
 
             ' All rows belong to one customer, so the name and card come from the first row.

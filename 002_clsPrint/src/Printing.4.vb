@@ -156,7 +156,7 @@ Partial Public Class Printing
                         strGroupName = strGroupName & AssignCmd(Printing.Command.Normal, False, False)
                         ' The date is printed at the left and the time at the right. The gap
                         ' is the width minus both lengths.
-                        strGroupName = strGroupName & AssignCmd(Printing.Command.Left, True, False) & Format(ds.Tables(0).Rows(r)("KOTDateTime"), MainDateDisplayFormat) & Space(iCol - (Format(ds.Tables(0).Rows(r)("KOTDateTime"), MainDateDisplayFormat).Length + Format(ds.Tables(0).Rows(r)("KOTDateTime"), MainTimeDisplayFormat).Length)) & Format(ds.Tables(0).Rows(r)("KOTDateTime"), MainTimeDisplayFormat) & vbNewLine
+                        strGroupName = strGroupName & AssignCmd(Printing.Command.Left, True, False) & Format(ds.Tables(0).Rows(r)("KOTDateTime"), MainDateDisplayFormat) & Space(Math.Max(0, iCol - (Format(ds.Tables(0).Rows(r)("KOTDateTime"), MainDateDisplayFormat).Length + Format(ds.Tables(0).Rows(r)("KOTDateTime"), MainTimeDisplayFormat).Length))) & Format(ds.Tables(0).Rows(r)("KOTDateTime"), MainTimeDisplayFormat) & vbNewLine
                     End If
 
                     '' split the order by into lines''''

@@ -168,7 +168,7 @@ Partial Public Class Printing
 
                 ' Date goes left and time goes right on one line. Either 57 or 1 turns this on.
                 If iPrintCouponDate = 57 Or iPrintCouponDate = 1 Then
-                    strHeader &= (AssignCmd(Command.Normal, False, False) & AssignCmd(Command.Left, True, False)) & CultureDate(.Rows(0).Item("VoucherDate")).ToString(MainDateBillFormat) & Space(iCol - (CultureDate(.Rows(0).Item("VoucherDate")).ToString(MainDateBillFormat).Length + CultureDate(.Rows(0).Item("VoucherDate")).ToString(MainTimeDisplayFormat).Length)) & CultureDate(.Rows(0).Item("VoucherDate")).ToString(MainTimeDisplayFormat) & vbNewLine
+                    strHeader &= (AssignCmd(Command.Normal, False, False) & AssignCmd(Command.Left, True, False)) & CultureDate(.Rows(0).Item("VoucherDate")).ToString(MainDateBillFormat) & Space(Math.Max(0, iCol - (CultureDate(.Rows(0).Item("VoucherDate")).ToString(MainDateBillFormat).Length + CultureDate(.Rows(0).Item("VoucherDate")).ToString(MainTimeDisplayFormat).Length))) & CultureDate(.Rows(0).Item("VoucherDate")).ToString(MainTimeDisplayFormat) & vbNewLine
                 End If
                 If .Rows(0).Item("ServiceModeName") <> "" Then
                     strHeader &= ((((AssignCmd(Command.Center, False, False) & AssignCmd(Command.Bold, False, True)) & .Rows(0).Item("ServiceModeName") & IIf(.Rows(0).Item("TagOfTable") <> "", " | Tag Order# " & .Rows(0).Item("TagOfTable"), "")) & AssignCmd(Command.Normal, False, False) & AssignCmd(Command.Left, False, False)) & vbNewLine)

@@ -188,13 +188,12 @@ Partial Public Class Printing
                 End If
 
                 If iPrintDateTimeTag = mdlStandard.OptionResult.Yes Or iPrintDateTimeTag = mdlStandard.OptionResult.Tag Then
-                    ' The date sits at the left and the time at the right of iCol. Space throws if
-                    ' the formatted date and time together are longer than iCol, and the Catch
-                    ' below then shows the message.
+                    ' The date sits at the left and the time at the right of iCol. If the formatted
+                    ' date and time together are longer than iCol, no gap is left between them.
                     strTagHeading = strTagHeading & AssignCmd(Command.Normal, False, False) & AssignCmd(Command.Left, True, False) & _
                                                                 Format(ds.Tables(0).Rows(row).Item("KOTDateTime"), MainDateDisplayFormat) & _
-                                                                Space(iCol - (Format(ds.Tables(0).Rows(row).Item("KOTDateTime"), MainDateDisplayFormat).Length + _
-                                                                              Format(ds.Tables(0).Rows(row).Item("KOTDateTime"), MainTimeDisplayFormat).Length)) & _
+                                                                Space(Math.Max(0, iCol - (Format(ds.Tables(0).Rows(row).Item("KOTDateTime"), MainDateDisplayFormat).Length + _
+                                                                              Format(ds.Tables(0).Rows(row).Item("KOTDateTime"), MainTimeDisplayFormat).Length))) & _
                                                                 Format(ds.Tables(0).Rows(row).Item("KOTDateTime"), MainTimeDisplayFormat) & vbCrLf
                 End If
 
@@ -270,9 +269,9 @@ Partial Public Class Printing
                 End If
                 strTagHeading = strTagHeading & AssignCmd(Command.Normal, False, False) & AssignCmd(Command.None, True, False) & repstr
 
-                ' Order on paper: banner and table/KOT first, then Order By, date/time, Bill# and
-                ' the separator.
-                strHeader = strItemText & strTagHeading & vbCrLf
+                ' Order on paper: blank lines, banner and table/KOT first, then Order By,
+                ' date/time, Bill# and the separator.
+                strHeader = strHeader & strItemText & strTagHeading & vbCrLf
 
                 ' text keeps the header so it can be repeated on every tag.
                 text = strHeader
@@ -281,7 +280,7 @@ Partial Public Class Printing
 
                 ' Counting pass that sets the total in "n of total" for this KOT. Only main item
                 ' rows count, meaning ProductID equals ModifierProductID, the row is not
-                ' cancelled, and PrintTag is neither No nor False. OnItem adds 1 and OnQty adds
+                ' cancelled, and PrintTag is neither No nor False. OnItem and OnModifier add 1 and OnQty adds
                 ' the quantity. Example: an OnQty item with quantity 3 and an OnItem item with
                 ' quantity 2 give a total of 4. Other PrintTag values add nothing.
                 i = row
@@ -294,7 +293,7 @@ Partial Public Class Printing
                     ElseIf dt.Rows(i).Item("CancellationReasonID") > 0 Then
                         i = i + 1
                     Else
-                        If dt.Rows(i).Item("PrintTag") = mdlStandard.OptionResult.OnItem Then
+                        If dt.Rows(i).Item("PrintTag") = mdlStandard.OptionResult.OnItem OrElse dt.Rows(i).Item("PrintTag") = mdlStandard.OptionResult.OnModifier Then
                             ModifierCounter = ModifierCounter + 1
                         ElseIf dt.Rows(i).Item("PrintTag") = mdlStandard.OptionResult.OnQty Then
                             ModifierCounter = ModifierCounter + dt.Rows(i).Item("Quantity")
@@ -350,10 +349,10 @@ Partial Public Class Printing
                             End If
                         End If
                         If (dt.Rows(row).Item("ProductID").ToString = dt.Rows(row).Item("ModifierProductID").ToString) Then
-                            ' An OnModifier item prints its real quantity on a single tag. Any
+                            ' An OnItem or OnModifier item prints its real quantity on a single tag. Any
                             ' other item prints "1" and gets one tag per unit. Example: quantity 3
                             ' gives three tags, each showing 1.
-                            If iItemPrintTag = mdlStandard.OptionResult.OnModifier Then
+                            If iItemPrintTag = mdlStandard.OptionResult.OnModifier OrElse iItemPrintTag = mdlStandard.OptionResult.OnItem Then
                                 strItemText = strItemText & AssignCmd(Command.Bold, False, True) & Format(dt.Rows(row).Item("Quantity"), HashTable4Print(clsPrint.Printing.Key.FormatKOTQty)).ToString & Space(1)
                                 ModifierProductQuantity = 1
                             Else
@@ -457,8 +456,8 @@ Partial Public Class Printing
 
 
                 ' The buffered tags for this KOT and printer are sent as "FT". The buffer is
-                ' cleared and PrintOnK1 moves to the next row's KOT only when MakePrintingFile
-                ' returns True.
+                ' always cleared, and PrintOnK1 moves to the next row's KOT only when
+                ' MakePrintingFile returns True.
                 If MakePrintingFile(FromStation, ExistingPrinter, strPrinterName, PrintOnK1, "FT", 0, "", strBillNumber, Nothing, iReturnType, strReturnString) Then
                     ExistingPrinter = ""
                     ' Stops before Rows(row) is read past the last row.
@@ -466,6 +465,8 @@ Partial Public Class Printing
                         Exit Do
                     End If
                     PrintOnK1 = dt.Rows(row).Item("KOTNumber")
+                Else
+                    ExistingPrinter = ""
                 End If
 
 NextRecord:
