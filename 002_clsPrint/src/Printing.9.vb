@@ -250,7 +250,7 @@ Partial Public Class Printing
             If iCounter > 0 Then
                 ' Only lines after the first take iFillCharCount copies of strFillChar as an
                 ' indent.
-                strTempString = strStartChar & strTempString & New String(strFillChar, iFillCharCount) & Mid(strTemp, iStartFrom + 1, iCharCount) & strEndChar & strSeprator
+                strTempString = strTempString & strStartChar & New String(strFillChar, iFillCharCount) & Mid(strTemp, iStartFrom + 1, iCharCount) & strEndChar & strSeprator
             Else
                 strTempString = strStartChar & strTempString & Mid(strTemp, iStartFrom + 1, iCharCount) & strEndChar & strSeprator
             End If
