@@ -31,8 +31,10 @@ Public Class clsDataAccess
                 End If
                 Return iReturnValue
             Catch ex As Exception
+                Client.Abort()
+                If sMessage = "" Then sMessage = ex.Message
                 DisplayMessage(My.Resources.clsPrint.Information, "", sMessage, MessageBoxType.fusOKOnly, "", True, 0, MessageFocusButton.fus1stButton)
-                log4net1.logger.Log(sMessage, LogType.Errors)
+                log4net1.logger.Log(ex.ToString, LogType.Errors)
             End Try
             Return 0
         Else
@@ -76,8 +78,9 @@ Public Class clsDataAccess
 
                         DisplayMessage(My.Resources.clsPrint.Information, "", My.Resources.clsPrint.ServerError, MessageBoxType.fusExitOnly, "", True, 0, MessageFocusButton.fus1stButton)
 
-                    ElseIf ex.Message.Contains("Unable to find index entry") = True And ex.Message.Contains("index is corrupt or there is a problem with the current update plan") = True And ex.Message.Contains("A severe error occurred on the current Command") = True Then
+                    ElseIf ex.Message.Contains("Unable to find index entry") = True And ex.Message.Contains("index is corrupt or there is a problem with the current update plan") = True And ex.Message.Contains("A severe error occurred on the current Command") = True And (iCheckNoOfTimes <= 3) Then
 
+                        iCheckNoOfTimes = iCheckNoOfTimes + 1
                         Continue Do
 
                     ElseIf ex.Message.Contains("deadlock") = True And (iCheckNoOfTimes <= 3) Then
@@ -137,7 +140,8 @@ Public Class clsDataAccess
                 End If
                 Return ds
             Catch ex As Exception
-                log4net1.logger.Log(sMessage, LogType.Errors)
+                Client.Abort()
+                log4net1.logger.Log(sMessage & " " & ex.ToString, LogType.Errors)
             End Try
             Return Nothing
         Else
@@ -193,7 +197,7 @@ Public Class clsDataAccess
                         CheckConnection(sConnString)
                         iCheckNoOfTimes = iCheckNoOfTimes + 1
                         Continue Do
-                    ElseIf ex.Message.Contains("SQL Server service has been paused") = True Or ex.Message.Contains("A severe error occurred on the current Command") = True Then
+                    ElseIf (ex.Message.Contains("SQL Server service has been paused") = True Or ex.Message.Contains("A severe error occurred on the current Command") = True) And (iCheckNoOfTimes <= 3) Then
 
                         'Server Paused for maintenance/back-up activity
                         'The current command has been terminated. The results, if any, should be discarded.A severe error occurred on the current Command.The results, if any, should be discarded.
@@ -244,14 +248,27 @@ Public Class clsDataAccess
         Dim strMessage As String = ""
         Dim strDuplicate As String = output1.ToString
 
+        Dim clientSave As IxrinixService.Service1Client = Nothing
         Try
-            Dim clientSave As New IxrinixService.Service1Client()
+            clientSave = New IxrinixService.Service1Client()
             clientSave.ChannelFactory.Endpoint.Address = New System.ServiceModel.EndpointAddress(New Uri(Printing.ServicePath, UriKind.Absolute))
 
 
             Bvalue = SaveData(clientSave, strConString, False, strMessage, xElement, IIf(bRemoteInsert = True, False, bExportData), iMLDataType, iCreateLocationID, iModifyLocationID, iForOrToLocationID, iFromLocationID, strReturnKey, output1, bFromOutside, bSecurutyCheck, bValidateXML, iTimeOut, iCheckNoOfTime, bRemoteInsert, bSeedData)
         Catch ex As Exception
             log4net1.logger.Log(ex.Message, LogType.Errors)
+        Finally
+            If clientSave IsNot Nothing Then
+                If clientSave.State = ServiceModel.CommunicationState.Faulted Then
+                    clientSave.Abort()
+                ElseIf clientSave.State <> ServiceModel.CommunicationState.Closed Then
+                    Try
+                        clientSave.Close()
+                    Catch
+                        clientSave.Abort()
+                    End Try
+                End If
+            End If
         End Try
 
         xElement = Nothing
