@@ -730,6 +730,9 @@ Public Class clsXmlUtility
         strNewNumber = strLastNumber
         strLastNumber = Right(strLastNumber, 1)
         If strLastNumber >= strDigit(ibase - 1) Then
+            If strNewNumber.Length <= 1 Then
+                Throw New InvalidOperationException("No further ID is available for the configured number of characters.")
+            End If
             strResult = ReturnNewNumber(Left(strNewNumber, strNewNumber.Length - 1), ibase) & strDigit(0)
         Else
             Do While strDigit(iCounter) <> strLastNumber And iCounter < UBound(strDigit)

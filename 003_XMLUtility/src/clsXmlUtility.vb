@@ -1271,6 +1271,9 @@ Public Class clsXmlUtility
         strLeftValue = strLastNumber 'Value for last number
         strLastNumber = Right(strLastNumber, 1)
         If strLastNumber >= smallBase(ibase - 1) Then
+            If strLeftValue.Length <= 1 Then
+                Throw New InvalidOperationException("No further ID is available for the configured number of characters.")
+            End If
             newValue = ReturnNewNumber(Left(strLeftValue, strLeftValue.Length - 1), ibase) & smallBase(0)
         Else
             While (smallBase(i) <> strLastNumber) And (i < UBound(smallBase))

@@ -65,5 +65,7 @@ Public Class ClsXmlUtilityTests
         Assert.Equal("100", clsXmlUtility.ReturnNewNumber("0PP", clsXmlUtility.Base.TwentySix))
         Assert.Equal("0Z", clsXmlUtility.ReturnNewNumber("0Y", clsXmlUtility.Base.ThirtySix))
         Assert.Equal("200", clsXmlUtility.ReturnNewNumber("1ZZ", clsXmlUtility.Base.ThirtySix))
+        ' Past the highest ID of its width there is none left, rather than a repeat of the first.
+        Assert.Throws(Of InvalidOperationException)(Function() clsXmlUtility.ReturnNewNumber("999", clsXmlUtility.Base.Ten))
     End Sub
 End Class
