@@ -136,7 +136,7 @@ Public Class frmMessageBox
                         Case Keys.O
                             cmdButton1_Click()
                         Case Keys.C
-                            cmdButton2_Click()
+                            If Not e.Control Then cmdButton2_Click()
                     End Select
                 Case MessageBoxType.fusOkExit
                     Select Case e.KeyValue
@@ -157,7 +157,7 @@ Public Class frmMessageBox
                         Case Keys.X
                             cmdButton2_Click()
                         Case Keys.C
-                            cmdButton3_Click()
+                            If Not e.Control Then cmdButton3_Click()
                     End Select
                 Case MessageBoxType.fusYesNo
                     Select Case e.KeyValue
@@ -171,7 +171,7 @@ Public Class frmMessageBox
                         Case Keys.R
                             cmdButton1_Click()
                         Case Keys.C
-                            cmdButton2_Click()
+                            If Not e.Control Then cmdButton2_Click()
                     End Select
                 Case MessageBoxType.fusRetryIgnoreAdd
                     Select Case e.KeyValue
@@ -848,11 +848,13 @@ Public Class frmMessageBox
         Dim grph As Graphics = e.Graphics
         Dim lineargradientBrush As New LinearGradientBrush(New Point(0, 10), New Point(10, 20), Color.Transparent, Color.Transparent)
         grph.FillRectangle(lineargradientBrush, lblCaption.ClientRectangle)
-        grph.DrawString("SyveRio", topFont, New Pen(lblCaption.ForeColor).Brush, 1, 6)
-        grph.DrawString("®", detailFont, New Pen(lblCaption.ForeColor).Brush, 59, 5)
-        ' Shows only the revision part of the application version, unlike the Ctrl+C text, which
-        ' adds the build.
-        grph.DrawString("FusionERP 8." & My.Application.Info.Version.Revision, topFont, New Pen(lblCaption.ForeColor).Brush, 72, 6)
+        Using captionBrush As Brush = New SolidBrush(lblCaption.ForeColor)
+            grph.DrawString("SyveRio", topFont, captionBrush, 1, 6)
+            grph.DrawString("®", detailFont, captionBrush, 59, 5)
+            ' Shows only the revision part of the application version, unlike the Ctrl+C text, which
+            ' adds the build.
+            grph.DrawString("FusionERP 8." & My.Application.Info.Version.Revision, topFont, captionBrush, 72, 6)
+        End Using
         lineargradientBrush.Dispose()
     End Sub
 
