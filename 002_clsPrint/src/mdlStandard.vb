@@ -198,8 +198,8 @@ Public Module mdlStandard
         'isTrim is to check wheather trim requireed or not
 
         Dim strFixResult As String = ""
-        strFixResult = Replace(strFixResult, "!", "")
-        strFixResult = Replace(strUserInput, "'", "")
+        strFixResult = Replace(strUserInput, "!", "")
+        strFixResult = Replace(strFixResult, "'", "")
         strFixResult = Replace(strFixResult, "~", "")
         strFixResult = Replace(strFixResult, ";", "")
         strFixResult = Replace(strFixResult, """", "")
@@ -223,7 +223,7 @@ Public Module mdlStandard
         Dim iAscValue As Integer = 0
         Dim strFixedString As String = ""
         For i As Integer = 0 To strString.Trim.Length - 1
-            iAscValue = Asc(strString.Substring(i, 1))
+            iAscValue = Asc(strString.Trim.Substring(i, 1))
             'When we will be restricted the characters which are not alphabet and number
             ' Then we will be ignoring special characters and replace by .(Uni Code 46) from the presented string and return the value 
             Select Case iDataType
@@ -434,14 +434,16 @@ L0:
         Dim bResult As Boolean = False
         Cursor.Current = Cursors.WaitCursor
         Try
-            Dim conn As New SqlConnection(strConString)
+            Using conn As New SqlConnection(strConString)
             conn.Open()
             Dim cmd As New SqlCommand("sp_tables", conn)
             cmd.CommandType = CommandType.StoredProcedure
             Dim CDR As SqlDataReader = cmd.ExecuteReader
             conn.Close()
             bResult = True
+            End Using
         Catch ex As Exception
+            Cursor.Current = Cursors.Default
             Return bResult
         End Try
         Cursor.Current = Cursors.Default
