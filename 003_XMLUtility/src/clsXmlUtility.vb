@@ -376,7 +376,7 @@ Public Class clsXmlUtility
                                 End If
 
                                 e.Attribute("IDColumnName").Remove()
-                                e.Attribute("KeyName").Remove()
+                                e.Attributes("KeyName").Remove()
                                 e.Attribute("GenerateID").Remove()
                                 e.Attribute("NoOfChar").Remove()
                                 e.Attribute("Base").Remove()
@@ -392,7 +392,7 @@ Public Class clsXmlUtility
                                 End If
                                 If e.Attributes("GenID8Remote").Any = False Then
                                     e.Attribute("IDColumnName").Remove()
-                                    e.Attribute("KeyName").Remove()
+                                    e.Attributes("KeyName").Remove()
                                     e.Attribute("GenerateID").Remove()
                                 End If
                                 strID = ""
@@ -411,7 +411,7 @@ Public Class clsXmlUtility
                             End If
 
                             e.Attribute("IDColumnName").Remove()
-                            e.Attribute("KeyName").Remove()
+                            e.Attributes("KeyName").Remove()
                             e.Attribute("GenerateChildID").Remove()
                             e.Attribute("NoOfChar").Remove()
                             e.Attribute("Base").Remove()
