@@ -27,35 +27,35 @@ Public Class DataAccessTests
 
         ' query (from the file named), result table, columns, rows expected
         Dim cases = {
-            ({"Printing.24.vb: [names], ISNULL, CONVERT, string +",
+            ({"Printing.CreateCustStatement.vb: [names], ISNULL, CONVERT, string +",
               "SELECT H.VchIDPrefix + (CASE WHEN H.VchIDPrefix <> '' THEN '/' ELSE '' END) + H.VchIDYMD + (CASE WHEN H.VchIDYMD <> '' THEN '/' ELSE '' END) + CONVERT(NVARCHAR,H.VchNumber) + '/' + CONVERT(NVARCHAR,H.SerialNumber) AS ChkVchNumber, " &
               "P.Amount * -1 AS Amount, 'Sale' AS [FormatType], ISNULL(MOP.MOPName, '') AS [MOPName] FROM (SaleHeader AS H INNER JOIN SalePayment AS P ON H.SerialNumber = P.SerialNumber) INNER JOIN [ModeOfPayment] AS MOP ON P.MOPID=MOP.MOPID WHERE H.CustomerID = 'C338'",
               "0", "ChkVchNumber,Amount,FormatType,MOPName", "18/338.0002 -30.000 Sale Cash; TB/2403/17/338.0001 -100.000 Sale Cash; TB/2403/17/338.0001 -50.500 Sale Visa [Card]"}),
-            ({"Printing.18.vb: TOP",
+            ({"Printing.ServiceTicketAndOrderPrint.vb: TOP",
               "SELECT TOP 3 H.VoucherDate, H.SerialNumber, Cu.CustomerName, Cu.CardID FROM SaleHeader AS H INNER JOIN CustomerDetail AS Cu ON H.CustomerID = Cu.CustomerID WHERE H.CustomerID='C338' AND H.TableName<>'' ORDER BY H.VoucherDate DESC",
               "0", "SerialNumber,CardID", "338.0001 CARD338; 338.0002 CARD338; 338.0003 CARD338"}),
-            ({"Printing.15.vb: recursive WITH into ## tables, read by the Balance CASE",
+            ({"Printing.VoucherPosPrint.vb: recursive WITH into ## tables, read by the Balance CASE",
               "IF  EXISTS (SELECT * FROM sys.objects WHERE object_id = OBJECT_ID(N'##Temp') AND type in (N'U')) DROP TABLE ##Temp; IF  EXISTS (SELECT * FROM tempdb..sysObjects WHERE Name = N'##Temp') DROP TABLE Tempdb..##Temp; " &
               "WITH Hier (MainID, ParentID) AS (SELECT DISTINCT GroupID, ParentGroupID FROM GroupMaster WHERE GroupID = 23 UNION ALL SELECT GroupID, ParentGroupID FROM GroupMaster AS G JOIN Hier AS H ON H.MainID = ParentGroupID WHERE GroupID <> 23) SELECT * INTO ##Temp FROM Hier ; " &
               "IF  EXISTS (SELECT * FROM sys.objects WHERE object_id = OBJECT_ID(N'##Temp2') AND type in (N'U')) DROP TABLE ##Temp2; IF  EXISTS (SELECT * FROM tempdb..sysObjects WHERE Name = N'##Temp2') DROP TABLE Tempdb..##Temp2; " &
               "WITH Hier (MainID, ParentID) AS (SELECT DISTINCT GroupID, ParentGroupID FROM GroupMaster WHERE GroupID = 8 UNION ALL SELECT GroupID, ParentGroupID FROM GroupMaster AS G JOIN Hier AS H ON H.MainID = ParentGroupID WHERE GroupID <> 8) SELECT * INTO ##Temp2 FROM Hier; " &
               "SELECT GroupID, (CASE WHEN GroupID IN (SELECT MainID FROM ##Temp UNION ALL SELECT MainID FROM ##Temp2) THEN 1 ELSE 0 END) AS Balance FROM GroupMaster WHERE GroupID > 3380",
               "0", "GroupID,Balance", "3381 1; 3382 1; 3383 1; 3384 0"}),
-            ({"Printing.17.vb: PIVOT of MOPSummary",
+            ({"Printing.MOPSummary.vb: PIVOT of MOPSummary",
               "SELECT UserName, ISNULL([Cash], 0) AS [Cash], ISNULL([Visa [Card]]], 0) AS [Visa [Card]]] FROM (SELECT U.UserName, U.UserID, M.MOPName, SUM(P.Amount - P.ReturnAmount) AS MOPAmount FROM (SaleHeader AS H LEFT JOIN UserMaster AS U ON U.UserID = H.UserID) " &
               "INNER JOIN (SalePayment AS P INNER JOIN ModeOfPayment AS M ON M.MOPID = P.MOPID) ON H.SerialNumber = P.SerialNumber WHERE CONVERT(DATETIME, CONVERT(VARCHAR, H.VoucherDate, 111), 102) = CONVERT(DateTime, '2024/03/05', 102) AND H.UserID = 338 AND P.IsTIP = 0 " &
               "GROUP BY U.UserName, U.[UserID], M.MOPName) AS X PIVOT (SUM (MOPAmount) FOR MOPName IN ( [Cash], [Visa [Card]]])) AS Pvt",
               "0", "UserName,Cash,Visa [Card]", "asha 120.000 50.500"}),
-            ({"Printing.10.vb: sub-menu split of the KOT query",
+            ({"Printing.PrintingQuery.vb: sub-menu split of the KOT query",
               "SELECT RC1.ProductID, ISNULL(SM1.DataName, '') AS [SubMenu] FROM RestMenuChild AS RC1 LEFT JOIN (SELECT MenuID, ProductID, MAX(CONVERT(Int, SubMenu)) AS SubMenuID FROM (SELECT A.MenuID,  A.ProductID, Split.a.value('.', 'VARCHAR(10)') AS SubMenu FROM " &
               "(SELECT MenuID, ProductID, CAST ('<M>' + REPLACE(SubMenu, ',', '</M><M>') + '</M>' AS XML) AS SubMenu FROM RestMenuChild) AS A CROSS APPLY SubMenu.nodes ('/M') AS Split(a)) AS X GROUP BY MenuID, ProductID) AS WS ON WS.MenuID = " &
               "RC1.MenuId ANd WS.ProductID = RC1.ProductID LEFT JOIN MatrixListMaster AS SM1 ON SM1.DataID = WS.SubMenuID WHERE RC1.MenuID = 338",
               "0", "ProductID,SubMenu", "P338 Large; Q338 "}),
-            ({"Printing.3.vb: SP_KOTPrinting, unprinted KOTs", "EXEC SP_KOTPrinting 78, 0, 0, 338.0001, 1, 0, ''", "1", "KOTNumber", "41.0000; 42.0000"}),
-            ({"Printing.3.vb: SP_KOTPrinting, running table", "EXEC SP_KOTPrinting 78, 0, 0, 338.0001, 1, 0, ''", "2", "RunningTable", "Running Table"}),
-            ({"Printing.19.vb: sp_TouchPOSBillPrint, bill lines",
+            ({"Printing.PrinterCommandsAndKOT.vb: SP_KOTPrinting, unprinted KOTs", "EXEC SP_KOTPrinting 78, 0, 0, 338.0001, 1, 0, ''", "1", "KOTNumber", "41.0000; 42.0000"}),
+            ({"Printing.PrinterCommandsAndKOT.vb: SP_KOTPrinting, running table", "EXEC SP_KOTPrinting 78, 0, 0, 338.0001, 1, 0, ''", "2", "RunningTable", "Running Table"}),
+            ({"Printing.ShowPreview.vb: sp_TouchPOSBillPrint, bill lines",
               "EXEC sp_TouchPOSBillPrint 'Head', '', 'Tax Invoice', 'Thanks' ,2, 3, 2, 2, 338.0001, 'dd/MM/yyyy', 'HH:mm' , 'srv\', 'S338'", "0", "ProductID,Quantity,DocumentTitle", "P338 1.000 Tax Invoice; P338 2.000 Tax Invoice; Q338 1.500 Tax Invoice"}),
-            ({"Printing.19.vb: sp_TouchPOSBillPrint, payments",
+            ({"Printing.ShowPreview.vb: sp_TouchPOSBillPrint, payments",
               "EXEC sp_TouchPOSBillPrint 'Head', '', 'Tax Invoice', 'Thanks' ,2, 3, 2, 2, 338.0001, 'dd/MM/yyyy', 'HH:mm' , 'srv\', 'S338'", "5", "MOPName,Amount", "Cash 100.000; Visa [Card] 50.500"})}
         For Each c In cases
             Assert.Equal(c(0) & ": " & c(4), c(0) & ": " & Rows(clsDataAccess.ExecuteDataSet(con, c(1), 600, False, False).Tables(CInt(c(2))), c(3)))
