@@ -1,4 +1,4 @@
-' Jobs 24 and 25 on a real SqlConnection and SqlTransaction opened on the SQL Server stand-in.
+' The key generators and the outbox on a real SqlConnection and SqlTransaction opened on the SQL Server stand-in.
 Public Class GeneratorOutboxTests
 
     ' Runs set-up SQL on the caller's connection and transaction

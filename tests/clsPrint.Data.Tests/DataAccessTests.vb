@@ -1,6 +1,6 @@
 ''' <summary>
-''' Job 21 on the direct path (Printing.DirectServicePath empty: clsDataAccess talks to the SQL Server stand-in itself)
-''' and the database helpers of job 22. The queries are the print files' own text with test values put in.
+''' clsDataAccess on the direct path (Printing.DirectServicePath empty: clsDataAccess talks to the SQL Server stand-in itself)
+''' and mdlStandard's database helpers. The queries are the print files' own text with test values put in.
 ''' </summary>
 Public Class DataAccessTests
     Private ReadOnly con As String = TestDb.ConnectionString

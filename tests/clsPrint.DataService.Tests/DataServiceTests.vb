@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 21 through the data service stand-in (stubs/DataService) at the address of this project's App.config:
+''' clsDataAccess through the data service stand-in (stubs/DataService) at the address of this project's App.config:
 ''' set-up and checks go straight to the database (TestDb), the job itself through the service.
 ''' </summary>
 Public Class DataServiceTests

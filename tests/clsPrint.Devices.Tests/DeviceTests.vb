@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 16: the cash drawer and the pole display through POS for .NET. A station's drawer is named by its row
+''' The cash drawer and the pole display through POS for .NET. A station's drawer is named by its row
 ''' (StationMaster.CashDrawer -> OPOSMaster.OPOSName); the devices file lists the devices there are, and the
 ''' devices' log shows what each job did to them.
 ''' </summary>

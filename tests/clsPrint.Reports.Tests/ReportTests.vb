@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 12: the POS reports on one day of one location: two bills (cash with change, card), a return paid back in cash,
+''' The POS reports on one day of one location: two bills (cash with change, card), a return paid back in cash,
 ''' stock, and a batch whose cash drawer was counted at opening and closing. A bill of the day before stays out.
 ''' </summary>
 Public Class ReportTests

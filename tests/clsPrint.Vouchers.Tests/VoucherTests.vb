@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 5 to 10 and 13: vouchers, statements and slips printed from rows put in the database, read back
+''' Vouchers, statements and slips printed from rows put in the database, read back
 ''' from the spool folder (ServerLocation\FR6station\printer.casenumber.copy.txt).
 ''' </summary>
 Public Class VoucherTests

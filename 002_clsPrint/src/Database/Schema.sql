@@ -4,7 +4,7 @@
 -- numeric(18,3). Flags read with CBool or compared with True are bit; flags summed or taken by MAX
 -- (SaleDetail.IsPrinted, CustomerMaster.Status) are int.
 
--- Printers and other POS devices. Jobs 1, 2, 3, 7-13, 16: Printing.vb, Printing.SetVariables.vb, Printing.PrinterCommandsAndKOT.vb, Printing.PrintKOTItems.vb, Printing.AddressesAndPrinterVariables.vb, Printing.PrinterCodesAndCashDrawer.vb, Printing.PrintKOTProduction.vb, PrintingQuery
+-- Printers and other POS devices. Read by Printing.vb, Printing.SetVariables.vb, Printing.PrinterCommandsAndKOT.vb, Printing.PrintKOTItems.vb, Printing.AddressesAndPrinterVariables.vb, Printing.PrinterCodesAndCashDrawer.vb, Printing.PrintKOTProduction.vb, PrintingQuery
 CREATE TABLE OPOSMaster (
     OPOSID int NOT NULL,
     OPOSName nvarchar(100),
@@ -43,7 +43,7 @@ CREATE TABLE OPOSMaster (
 )
 GO
 
--- Stations and their bill printer, cash drawer and barcode printer. Jobs 1, 2, 8-16: Printing.SetVariables.vb, Printing.AddressesAndPrinterVariables.vb, Printing.PrinterCodesAndCashDrawer.vb, Printing.PrintKOTProduction.vb, Printing.PrintBarcodeLabelInDOS.vb, mdlBarcode
+-- Stations and their bill printer, cash drawer and barcode printer. Read by Printing.SetVariables.vb, Printing.AddressesAndPrinterVariables.vb, Printing.PrinterCodesAndCashDrawer.vb, Printing.PrintKOTProduction.vb, Printing.PrintBarcodeLabelInDOS.vb, mdlBarcode
 CREATE TABLE StationMaster (
     StationID int NOT NULL,
     StationName nvarchar(100),
@@ -54,7 +54,7 @@ CREATE TABLE StationMaster (
 )
 GO
 
--- Printer redirection per printer and station. Jobs 1, 2, 3: Printing.SetVariables.vb, Printing.AddressesAndPrinterVariables.vb, PrintingQuery
+-- Printer redirection per printer and station. Read by Printing.SetVariables.vb, Printing.AddressesAndPrinterVariables.vb, PrintingQuery
 CREATE TABLE PrinterRedirectMaster (
     OPOSID int,
     StationID int,
@@ -63,7 +63,7 @@ CREATE TABLE PrinterRedirectMaster (
 )
 GO
 
--- Jobs 1, 3, 5, 8: Printing.SetVariables.vb, Printing.CouponsAndAmountInWords.vb, Printing.VoucherPosPrint.vb, LocationDetail
+-- Read by Printing.SetVariables.vb, Printing.CouponsAndAmountInWords.vb, Printing.VoucherPosPrint.vb, LocationDetail
 CREATE TABLE CurrencyMaster (
     CurrencyID int NOT NULL,
     Symbol nvarchar(10),
@@ -74,7 +74,7 @@ CREATE TABLE CurrencyMaster (
 )
 GO
 
--- Locations (companies). Jobs 1, 5, 8, 12, 24, 25: Printing.SetVariables.vb, Printing.CouponsAndAmountInWords.vb, Printing.VoucherPosPrint.vb, Printing.PrintCountingSlip.vb, Printing.XANDZReportPrint.vb, clsXmlUtility, LocationDetail
+-- Locations (companies). Read by Printing.SetVariables.vb, Printing.CouponsAndAmountInWords.vb, Printing.VoucherPosPrint.vb, Printing.PrintCountingSlip.vb, Printing.XANDZReportPrint.vb, clsXmlUtility, LocationDetail
 CREATE TABLE LocationMaster (
     LocationID int NOT NULL,
     LocationName nvarchar(100),
@@ -103,7 +103,7 @@ CREATE TABLE LocationMaster (
 )
 GO
 
--- Address masters. Jobs 3, 4, 8, 10, 12: PrintingQuery, Printing.VoucherPosPrint.vb, Printing.SaleAndStockReports.vb, Printing.ServiceTicketAndOrderPrint.vb, LocationDetail
+-- Address masters. Read by PrintingQuery, Printing.VoucherPosPrint.vb, Printing.SaleAndStockReports.vb, Printing.ServiceTicketAndOrderPrint.vb, LocationDetail
 CREATE TABLE CityMaster (
     CityID int NOT NULL,
     CityName nvarchar(100),
@@ -136,7 +136,7 @@ CREATE TABLE LocalityMaster (
 )
 GO
 
--- Users. Jobs 3, 7-14, 21: PrintingQuery, Printing.VoucherPosPrint.vb, Printing.MOPSummary.vb, Printing.PrintPrepaidTransaction.vb, Printing.JobberAndCustomerVouchers.vb, Printing.InventoryVoucherPrint.vb, Printing.PrintCountingSlip.vb, Printing.XANDZReportPrint.vb, Printing.PrintFoodTagBarcodeInDOS.vb, clsDataAccess.SaveData
+-- Users. Read by PrintingQuery, Printing.VoucherPosPrint.vb, Printing.MOPSummary.vb, Printing.PrintPrepaidTransaction.vb, Printing.JobberAndCustomerVouchers.vb, Printing.InventoryVoucherPrint.vb, Printing.PrintCountingSlip.vb, Printing.XANDZReportPrint.vb, Printing.PrintFoodTagBarcodeInDOS.vb, clsDataAccess.SaveData
 CREATE TABLE UserMaster (
     UserID int NOT NULL,
     UserName nvarchar(50),
@@ -145,7 +145,7 @@ CREATE TABLE UserMaster (
 )
 GO
 
--- Sale bills. Jobs 2, 3, 4, 6, 10, 12, 14, 17: PrintingQuery, Printing.CouponsAndAmountInWords.vb, Printing.SaleAndStockReports.vb, Printing.MOPSummary.vb, Printing.ServiceTicketAndOrderPrint.vb, Printing.ShowPreview.vb, Printing.CreateCustStatement.vb, Printing.XANDZReportPrint.vb, Printing.PrintFoodTagBarcodeInDOS.vb, SP_KOTPrinting, sp_TouchPOSBillPrint
+-- Sale bills. Read by PrintingQuery, Printing.CouponsAndAmountInWords.vb, Printing.SaleAndStockReports.vb, Printing.MOPSummary.vb, Printing.ServiceTicketAndOrderPrint.vb, Printing.ShowPreview.vb, Printing.CreateCustStatement.vb, Printing.XANDZReportPrint.vb, Printing.PrintFoodTagBarcodeInDOS.vb, SP_KOTPrinting, sp_TouchPOSBillPrint
 CREATE TABLE SaleHeader (
     SerialNumber numeric(18,4) NOT NULL,
     VoucherID int,
@@ -197,7 +197,7 @@ CREATE TABLE SaleHeader (
 )
 GO
 
--- Sale bill lines. Jobs 2, 3, 4, 6, 10, 12, 14, 17: PrintingQuery, Printing.PrinterCommandsAndKOT.vb, Printing.CouponsAndAmountInWords.vb, Printing.SaleAndStockReports.vb, Printing.MOPSummary.vb, Printing.ServiceTicketAndOrderPrint.vb, Printing.CreateCustStatement.vb, Printing.XANDZReportPrint.vb, Printing.PrintFoodTagBarcodeInDOS.vb, both procedures
+-- Sale bill lines. Read by PrintingQuery, Printing.PrinterCommandsAndKOT.vb, Printing.CouponsAndAmountInWords.vb, Printing.SaleAndStockReports.vb, Printing.MOPSummary.vb, Printing.ServiceTicketAndOrderPrint.vb, Printing.CreateCustStatement.vb, Printing.XANDZReportPrint.vb, Printing.PrintFoodTagBarcodeInDOS.vb, both procedures
 CREATE TABLE SaleDetail (
     SerialNumber numeric(18,4) NOT NULL,
     SrlNo int,
@@ -251,7 +251,7 @@ CREATE TABLE SaleDetail (
 )
 GO
 
--- Jobs 6, 12, 17: Printing.MOPSummary.vb, Printing.CreateCustStatement.vb, Printing.XANDZReportPrint.vb, sp_TouchPOSBillPrint
+-- Read by Printing.MOPSummary.vb, Printing.CreateCustStatement.vb, Printing.XANDZReportPrint.vb, sp_TouchPOSBillPrint
 CREATE TABLE SalePayment (
     SerialNumber numeric(18,4) NOT NULL,
     MOPID int,
@@ -264,7 +264,7 @@ CREATE TABLE SalePayment (
 )
 GO
 
--- Sale returns. Jobs 6, 12, 17: Printing.MOPSummary.vb, Printing.CreateCustStatement.vb, Printing.XANDZReportPrint.vb, GetPreviewQuery
+-- Sale returns. Read by Printing.MOPSummary.vb, Printing.CreateCustStatement.vb, Printing.XANDZReportPrint.vb, GetPreviewQuery
 CREATE TABLE SaleReturnHeader (
     SerialNumber numeric(18,4) NOT NULL,
     VoucherID int,
@@ -328,7 +328,7 @@ CREATE TABLE SaleReturnPayment (
 )
 GO
 
--- Sale orders. Jobs 4, 10, 12, 17: PrintingQuery, Printing.MOPSummary.vb, Printing.ServiceTicketAndOrderPrint.vb, Printing.XANDZReportPrint.vb, GetPreviewQuery
+-- Sale orders. Read by PrintingQuery, Printing.MOPSummary.vb, Printing.ServiceTicketAndOrderPrint.vb, Printing.XANDZReportPrint.vb, GetPreviewQuery
 CREATE TABLE SaleOrderHeader (
     SerialNumber numeric(18,4) NOT NULL,
     VoucherID int,
@@ -373,7 +373,7 @@ CREATE TABLE SaleOrderPayment (
 )
 GO
 
--- Delivery challans. Job 17: GetPreviewQuery
+-- Delivery challans. Read by GetPreviewQuery
 CREATE TABLE SaleChallanHeader (
     SerialNumber numeric(18,4) NOT NULL,
     VoucherID int,
@@ -399,7 +399,7 @@ CREATE TABLE SaleChallanDetail (
 )
 GO
 
--- Modes of payment. Jobs 6, 9, 12, 17: Printing.MOPSummary.vb, Printing.PrintPrepaidTransaction.vb, Printing.CreateCustStatement.vb, Printing.PrintCountingSlip.vb, Printing.XANDZReportPrint.vb, sp_TouchPOSBillPrint
+-- Modes of payment. Read by Printing.MOPSummary.vb, Printing.PrintPrepaidTransaction.vb, Printing.CreateCustStatement.vb, Printing.PrintCountingSlip.vb, Printing.XANDZReportPrint.vb, sp_TouchPOSBillPrint
 CREATE TABLE ModeOfPayment (
     MOPID int NOT NULL,
     MOPName nvarchar(50),
@@ -409,7 +409,7 @@ CREATE TABLE ModeOfPayment (
 GO
 
 -- Customers with their printable address (Cu_ columns; the "A" columns are the alternate address).
--- Jobs 2, 3, 4, 7, 10, 14, 17: PrintingQuery, Printing.ServiceTicketAndOrderPrint.vb, Printing.JobberAndCustomerVouchers.vb, SyveRio.Printing.vb, mdlBarcode.NewCustomerTicket, both procedures
+-- Read by PrintingQuery, Printing.ServiceTicketAndOrderPrint.vb, Printing.JobberAndCustomerVouchers.vb, SyveRio.Printing.vb, mdlBarcode.NewCustomerTicket, both procedures
 CREATE TABLE CustomerDetail (
     CustomerID nvarchar(20) NOT NULL,
     CardID nvarchar(20),
@@ -461,7 +461,7 @@ CREATE TABLE CustomerDetail (
 )
 GO
 
--- Customers and their prepaid cards. Jobs 6, 9, 10: Printing.ServiceTicketAndOrderPrint.vb, Printing.PrintPrepaidTransaction.vb, Printing.CreateCustStatement.vb
+-- Customers and their prepaid cards. Read by Printing.ServiceTicketAndOrderPrint.vb, Printing.PrintPrepaidTransaction.vb, Printing.CreateCustStatement.vb
 CREATE TABLE CustomerMaster (
     CustomerID nvarchar(20) NOT NULL,
     CustomerName nvarchar(100),
@@ -477,7 +477,7 @@ CREATE TABLE CustomerMaster (
 )
 GO
 
--- Restaurant and bill masters. Jobs 2, 3, 4, 14: PrintingQuery, Printing.PrintFoodTagBarcodeInDOS.vb, SP_KOTPrinting
+-- Restaurant and bill masters. Read by PrintingQuery, Printing.PrintFoodTagBarcodeInDOS.vb, SP_KOTPrinting
 CREATE TABLE LayoutMaster (
     LayoutID int NOT NULL,
     LayoutName nvarchar(50)
@@ -518,7 +518,7 @@ CREATE TABLE CancellationReasonMaster (
 )
 GO
 
--- The reasons as XANDZReportPrint joins them for sale lines. Job 12: Printing.XANDZReportPrint.vb
+-- The reasons as XANDZReportPrint joins them for sale lines. Read by Printing.XANDZReportPrint.vb
 CREATE VIEW CancellationReason AS
 SELECT CancellationReasonID, CancellationReasonName, ReduceInventory FROM CancellationReasonMaster
 GO
@@ -530,7 +530,7 @@ CREATE TABLE RestMenuMaster (
 )
 GO
 
--- Menu items: counter, food-tag option (PrintTag) and sub menus (comma list). Jobs 2, 3, 14: PrintingQuery, Printing.PrintFoodTagBarcodeInDOS.vb, SP_KOTPrinting
+-- Menu items: counter, food-tag option (PrintTag) and sub menus (comma list). Read by PrintingQuery, Printing.PrintFoodTagBarcodeInDOS.vb, SP_KOTPrinting
 CREATE TABLE RestMenuChild (
     MenuID int NOT NULL,
     ProductID nvarchar(20),
@@ -559,7 +559,7 @@ CREATE TABLE MatrixListMaster (
 )
 GO
 
--- Kitchen order tickets; SaleDetail.KOTNumber holds RestKOT.SerialNumber. Jobs 2, 3: PrintingQuery, SP_KOTPrinting
+-- Kitchen order tickets; SaleDetail.KOTNumber holds RestKOT.SerialNumber. Read by PrintingQuery, SP_KOTPrinting
 CREATE TABLE RestKOT (
     SerialNumber numeric(18,4) NOT NULL,
     NewKOTNumber int,
@@ -582,7 +582,7 @@ CREATE TABLE RoomMaster (
 )
 GO
 
--- Bill-wise references of accounting vouchers. Jobs 4, 8: PrintingQuery (SaleOrder), Printing.VoucherPosPrint.vb
+-- Bill-wise references of accounting vouchers. Read by PrintingQuery (SaleOrder), Printing.VoucherPosPrint.vb
 CREATE TABLE RefMaster (
     SerialNumber numeric(18,4) NOT NULL,
     AccountID int,
@@ -595,7 +595,7 @@ CREATE TABLE RefMaster (
 )
 GO
 
--- Product masters. Jobs 2, 3, 4, 6, 10-14, 17: PrintingQuery, Printing.SaleAndStockReports.vb, Printing.MOPSummary.vb, Printing.ServiceTicketAndOrderPrint.vb, Printing.CreateCustStatement.vb, Printing.JobberAndCustomerVouchers.vb, Printing.PrintBarcodeLabelInDOS.vb, Printing.InventoryVoucherPrint.vb, Printing.XANDZReportPrint.vb, Printing.PrintFoodTagBarcodeInDOS.vb, mdlBarcode, procedures
+-- Product masters. Read by PrintingQuery, Printing.SaleAndStockReports.vb, Printing.MOPSummary.vb, Printing.ServiceTicketAndOrderPrint.vb, Printing.CreateCustStatement.vb, Printing.JobberAndCustomerVouchers.vb, Printing.PrintBarcodeLabelInDOS.vb, Printing.InventoryVoucherPrint.vb, Printing.XANDZReportPrint.vb, Printing.PrintFoodTagBarcodeInDOS.vb, mdlBarcode, procedures
 CREATE TABLE DepartmentMaster (
     DepartmentID int NOT NULL,
     DepartmentName nvarchar(100)
@@ -683,7 +683,7 @@ FROM ProductMaster AS P
     LEFT JOIN MatrixMaster AS M ON M.MatrixID = P.MatrixID
 GO
 
--- Product children (batch, size, prices). Jobs 4, 7, 12, 14, 24: PrintingQuery, Printing.JobberAndCustomerVouchers.vb, Printing.PrintBarcodeLabelInDOS.vb, Printing.InventoryVoucherPrint.vb, Printing.XANDZReportPrint.vb, mdlBarcode, GenerateChildID
+-- Product children (batch, size, prices). Read by PrintingQuery, Printing.JobberAndCustomerVouchers.vb, Printing.PrintBarcodeLabelInDOS.vb, Printing.InventoryVoucherPrint.vb, Printing.XANDZReportPrint.vb, mdlBarcode, GenerateChildID
 CREATE TABLE ProductChildMaster (
     ProductChildID nvarchar(40) NOT NULL,
     ProductID nvarchar(20),
@@ -721,7 +721,7 @@ FROM ProductChildMaster AS C
 GO
 
 -- Locations with the names of their street, locality, city, state, country and currency symbol.
--- Jobs 3, 4, 6, 7, 9, 10, 12, 13, 17: PrintingQuery, Printing.SaleAndStockReports.vb, Printing.MOPSummary.vb, Printing.ServiceTicketAndOrderPrint.vb, Printing.PrintPrepaidTransaction.vb, Printing.PrintCustStatement.vb, Printing.CreateCustStatement.vb, Printing.JobberAndCustomerVouchers.vb, Printing.InventoryVoucherPrint.vb, SyveRio.Printing.vb
+-- Read by PrintingQuery, Printing.SaleAndStockReports.vb, Printing.MOPSummary.vb, Printing.ServiceTicketAndOrderPrint.vb, Printing.PrintPrepaidTransaction.vb, Printing.PrintCustStatement.vb, Printing.CreateCustStatement.vb, Printing.JobberAndCustomerVouchers.vb, Printing.InventoryVoucherPrint.vb, SyveRio.Printing.vb
 CREATE VIEW LocationDetail AS
 SELECT L.LocationID, L.LocationName, L.LocationCode, L.CompanyName, L.Address1, L.Address2, L.Address3,
     L.StreetNumber, L.StreetID, ST.StreetName, L.LocalityID, LO.LocalityName, L.CityID, C.CityName, S.StateName,
@@ -736,7 +736,7 @@ FROM LocationMaster AS L
     LEFT JOIN CurrencyMaster AS CU ON CU.CurrencyID = L.CurrencyID
 GO
 
--- Stock on hand. Job 12: Printing.SaleAndStockReports.vb (StockReportPOSPrint)
+-- Stock on hand. Read by Printing.SaleAndStockReports.vb (StockReportPOSPrint)
 CREATE TABLE Stock (
     LocationID int,
     ProductID nvarchar(20),
@@ -745,7 +745,7 @@ CREATE TABLE Stock (
 )
 GO
 
--- Taxes. Jobs 3, 4, 12, 13, 14, 17: PrintingQuery, Printing.InventoryVoucherPrint.vb, Printing.XANDZReportPrint.vb, mdlBarcode, sp_TouchPOSBillPrint
+-- Taxes. Read by PrintingQuery, Printing.InventoryVoucherPrint.vb, Printing.XANDZReportPrint.vb, mdlBarcode, sp_TouchPOSBillPrint
 CREATE TABLE TaxMaster (
     TaxID int NOT NULL,
     TaxName nvarchar(100),
@@ -762,7 +762,7 @@ CREATE TABLE TaxChild (
 )
 GO
 
--- Recipes and last purchase rates for the cost of goods sold. Job 12: Printing.XANDZReportPrint.vb
+-- Recipes and last purchase rates for the cost of goods sold. Read by Printing.XANDZReportPrint.vb
 CREATE TABLE ProductRecipeMaster (
     ProductID nvarchar(20),
     RecipeProductID nvarchar(20),
@@ -779,7 +779,7 @@ CREATE TABLE LastRate (
 )
 GO
 
--- Accounts. Jobs 7, 8, 12, 13, 14: Printing.VoucherPosPrint.vb, Printing.JobberAndCustomerVouchers.vb, Printing.InventoryVoucherPrint.vb, Printing.XANDZReportPrint.vb, mdlBarcode
+-- Accounts. Read by Printing.VoucherPosPrint.vb, Printing.JobberAndCustomerVouchers.vb, Printing.InventoryVoucherPrint.vb, Printing.XANDZReportPrint.vb, mdlBarcode
 CREATE TABLE GroupMaster (
     GroupID int NOT NULL,
     ParentGroupID int
@@ -793,7 +793,7 @@ CREATE TABLE AccountMaster (
 )
 GO
 
--- Accounts (suppliers, jobbers) with their address. Jobs 7, 13: Printing.JobberAndCustomerVouchers.vb, Printing.InventoryVoucherPrint.vb
+-- Accounts (suppliers, jobbers) with their address. Read by Printing.JobberAndCustomerVouchers.vb, Printing.InventoryVoucherPrint.vb
 CREATE TABLE AccountWithAdd (
     AccountID int NOT NULL,
     AccountName nvarchar(100),
@@ -820,7 +820,7 @@ CREATE TABLE CostCenterMaster (
 )
 GO
 
--- Accounting vouchers. Jobs 8, 12: Printing.VoucherPosPrint.vb, Printing.XANDZReportPrint.vb
+-- Accounting vouchers. Read by Printing.VoucherPosPrint.vb, Printing.XANDZReportPrint.vb
 CREATE TABLE TransactionMaster (
     SerialNumber numeric(18,4) NOT NULL,
     VoucherID int,
@@ -848,7 +848,7 @@ CREATE TABLE TransactionChild (
 )
 GO
 
--- Voucher types and their numbering. Jobs 7, 8, 12, 24: Printing.VoucherPosPrint.vb, Printing.JobberAndCustomerVouchers.vb, Printing.XANDZReportPrint.vb, SyveRio.Printing.vb, GenerateMemoID
+-- Voucher types and their numbering. Read by Printing.VoucherPosPrint.vb, Printing.JobberAndCustomerVouchers.vb, Printing.XANDZReportPrint.vb, SyveRio.Printing.vb, GenerateMemoID
 CREATE TABLE VoucherMaster (
     VoucherID int NOT NULL,
     VoucherName nvarchar(100),
@@ -859,14 +859,14 @@ CREATE TABLE VoucherMaster (
 )
 GO
 
--- Coded lists (To/By, numbering system, transaction types, salutations, ports). Jobs 6, 8, 9, 13, 14, 24
+-- Coded lists (To/By, numbering system, transaction types, salutations, ports).
 CREATE TABLE FormatMaster (
     FormatID int NOT NULL,
     FormatType nvarchar(100)
 )
 GO
 
--- Prepaid card transactions. Jobs 6, 9, 12: Printing.PrintPrepaidTransaction.vb, Printing.CreateCustStatement.vb, Printing.XANDZReportPrint.vb
+-- Prepaid card transactions. Read by Printing.PrintPrepaidTransaction.vb, Printing.CreateCustStatement.vb, Printing.XANDZReportPrint.vb
 CREATE TABLE PrepaidTransaction (
     SerialNumber numeric(18,4) NOT NULL,
     VoucherDate datetime,
@@ -888,7 +888,7 @@ CREATE TABLE PrepaidTransaction (
 GO
 
 -- Cash counted per mode of payment at the start and end of a batch (shift). DenominationOP and
--- DenominationCL hold the query that lists the counted notes. Job 12: Printing.PrintCountingSlip.vb, Printing.XANDZReportPrint.vb
+-- DenominationCL hold the query that lists the counted notes. Read by Printing.PrintCountingSlip.vb, Printing.XANDZReportPrint.vb
 CREATE TABLE CashDrawerBalancing (
     VoucherDate datetime,
     ClosingDate datetime,
@@ -913,7 +913,7 @@ CREATE TABLE BatchMaster (
 )
 GO
 
--- Service jobs: goods received from customers, sent to jobbers and back. Job 7: Printing.JobberAndCustomerVouchers.vb, SyveRio.Printing.vb
+-- Service jobs: goods received from customers, sent to jobbers and back. Read by Printing.JobberAndCustomerVouchers.vb, SyveRio.Printing.vb
 CREATE TABLE JobMaster (
     JobID int NOT NULL,
     JobName nvarchar(100)
@@ -1028,7 +1028,7 @@ CREATE TABLE RecdJobberDetail (
 )
 GO
 
--- Purchases. Jobs 13, 14: Printing.PrintBarcodeLabelInDOS.vb, Printing.InventoryVoucherPrint.vb, mdlBarcode (labels and purchase tickets)
+-- Purchases. Read by Printing.PrintBarcodeLabelInDOS.vb, Printing.InventoryVoucherPrint.vb, mdlBarcode (labels and purchase tickets)
 CREATE TABLE PurchaseHeader (
     SerialNumber numeric(18,4) NOT NULL,
     VoucherID int,
@@ -1174,7 +1174,7 @@ CREATE TABLE PurchaseOrderDetail (
 )
 GO
 
--- Stock journal and rate change vouchers whose items get labels. Job 14: Printing.PrintBarcodeLabelInDOS.vb
+-- Stock journal and rate change vouchers whose items get labels. Read by Printing.PrintBarcodeLabelInDOS.vb
 CREATE TABLE StockJournalHeader (
     SerialNumber numeric(18,4) NOT NULL,
     UDFField1 nvarchar(100),
@@ -1230,7 +1230,7 @@ CREATE TABLE RateChangeDetail (
 )
 GO
 
--- Stock transfers between locations. Job 13: Printing.InventoryVoucherPrint.vb
+-- Stock transfers between locations. Read by Printing.InventoryVoucherPrint.vb
 CREATE TABLE StockTransferHeader (
     SerialNumber numeric(18,4) NOT NULL,
     VoucherID int,
@@ -1270,7 +1270,7 @@ CREATE TABLE StockTransferDetail (
 )
 GO
 
--- Voucher charges. Jobs 12, 13, 17: Printing.InventoryVoucherPrint.vb, Printing.XANDZReportPrint.vb, sp_TouchPOSBillPrint
+-- Voucher charges. Read by Printing.InventoryVoucherPrint.vb, Printing.XANDZReportPrint.vb, sp_TouchPOSBillPrint
 CREATE TABLE ChargesMaster (
     ChargesID int NOT NULL,
     ChargesName nvarchar(100)
@@ -1288,7 +1288,7 @@ CREATE TABLE ChargesDetail (
 )
 GO
 
--- Barcode printers and their label files. Job 14: Printing.PrintBarcodeLabelInDOS.vb, Printing.PrintFoodTagBarcodeInDOS.vb, mdlBarcode.InitFusionPrinterVariables
+-- Barcode printers and their label files. Read by Printing.PrintBarcodeLabelInDOS.vb, Printing.PrintFoodTagBarcodeInDOS.vb, mdlBarcode.InitFusionPrinterVariables
 CREATE TABLE BarcodePrinterMaster (
     BCPrinterID int NOT NULL,
     BCPrinterName nvarchar(100),
@@ -1298,14 +1298,14 @@ CREATE TABLE BarcodePrinterMaster (
 )
 GO
 
--- Option data by option type (XML). Job 14: mdlBarcode.GetCodedNumber
+-- Option data by option type (XML). Read by mdlBarcode.GetCodedNumber
 CREATE TABLE OptionChild (
     OptionTypeID int NOT NULL,
     OptionData nvarchar(max)
 )
 GO
 
--- Serial number counters. Job 24: GenerateSerialNumber
+-- Serial number counters. Read by GenerateSerialNumber
 CREATE TABLE AutoNumber (
     TableName nvarchar(100) NOT NULL,
     FieldName nvarchar(100) NOT NULL,
@@ -1313,7 +1313,7 @@ CREATE TABLE AutoNumber (
 )
 GO
 
--- This database's own location, version and GUID. Jobs 21, 24, 25, 26: clsDataAccess.SaveData, clsXmlUtility
+-- This database's own location, version and GUID. Read by clsDataAccess.SaveData, clsXmlUtility
 CREATE TABLE Server (
     LocationID int,
     DatabaseVersion float,
@@ -1321,7 +1321,7 @@ CREATE TABLE Server (
 )
 GO
 
--- Which locations get which kinds of data. Job 25: SendDataToOutBox
+-- Which locations get which kinds of data. Read by SendDataToOutBox
 CREATE TABLE DataSendChild (
     DataSendID int,
     DataID int,
@@ -1330,7 +1330,7 @@ CREATE TABLE DataSendChild (
 )
 GO
 
--- Replication queues. Jobs 25, 26: SendDataToOutBox, SaveDataToInbox
+-- Replication queues. Read by SendDataToOutBox, SaveDataToInbox
 CREATE TABLE OutBoxData (
     ID numeric(18,4) NOT NULL,
     OutBoxXML nvarchar(max),
@@ -1347,7 +1347,7 @@ CREATE TABLE InboxData (
 GO
 
 -- Employees, their attendance (a row a day attended) and their pay lines by date; PayTypeID is
--- mdlStandard's OptionResult: Earnings 461, Deductions 462, Statutory_Deduction 463. Job 17: GetPreviewQuery (pay slip)
+-- mdlStandard's OptionResult: Earnings 461, Deductions 462, Statutory_Deduction 463. Read by GetPreviewQuery (pay slip)
 CREATE TABLE EmployeeMaster (
     EmpID nvarchar(20) NOT NULL,
     EmpName nvarchar(100)
