@@ -222,8 +222,9 @@ Public Module mdlStandard
     Public Function ReplaceFixedCharacters(ByVal strString As String, ByVal iDataType As iDataType) As String
         Dim iAscValue As Integer = 0
         Dim strFixedString As String = ""
+        strString = strString.Trim
         For i As Integer = 0 To strString.Trim.Length - 1
-            iAscValue = Asc(strString.Trim.Substring(i, 1))
+            iAscValue = Asc(strString.Substring(i, 1))
             'When we will be restricted the characters which are not alphabet and number
             ' Then we will be ignoring special characters and replace by .(Uni Code 46) from the presented string and return the value 
             Select Case iDataType
