@@ -6,6 +6,12 @@ Public Class DataServiceTests
     Private Shared ReadOnly Service As String = ConfigurationManager.AppSettings("DataService")
     Private ReadOnly con As String = TestDb.ConnectionString
 
+    ' Under Mono a service call made on a thread that holds WinForms' synchronization context (installed by the
+    ' first form or control, e.g. mdlStandard's) now and then never sees its answer and waits out the timeout.
+    Shared Sub New()
+        WindowsFormsSynchronizationContext.AutoInstall = False
+    End Sub
+
     Private Shared Function Lines(t As DataTable) As String()
         Return t.Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString() & " " & r(1).ToString()).ToArray()
     End Function
