@@ -17,6 +17,19 @@ Partial Public Class Printing
 
 #Region "Methods"
 
+    ''' <summary>
+    ''' Lets the binary formatter build only a data set and the types that its serialized form holds.
+    ''' </summary>
+    Private Class DataSetBinder
+        Inherits SerializationBinder
+        Private Shared ReadOnly Allowed As Type() = {GetType(DataSet), GetType(System.Data.SerializationFormat), GetType(SchemaSerializationMode), GetType(PropertyCollection), GetType(Version), GetType(ArrayList), GetType(BitArray), GetType(Hashtable)}
+        Public Overrides Function BindToType(assemblyName As String, typeName As String) As Type
+            Dim t As Type = Type.GetType(typeName & ", " & assemblyName)
+            If Array.IndexOf(Allowed, t) < 0 Then Throw New SerializationException(typeName)
+            Return t
+        End Function
+    End Class
+
     Public Shared Function DeCompressDataSet(ByVal byteArray() As Byte) As DataSet
         Dim dsTemp As DataSet
         Dim msDeCompressedStream As MemoryStream
@@ -25,7 +38,7 @@ Partial Public Class Printing
             Using GZipSt As New GZipStream(msCompressedStream, CompressionMode.Decompress)
                 msDeCompressedStream = New MemoryStream
                 GZipSt.CopyTo(msDeCompressedStream)
-                bf = New BinaryFormatter()
+                bf = New BinaryFormatter() With {.Binder = New DataSetBinder()}
                 msDeCompressedStream.Position = 0
                 dsTemp = bf.Deserialize(msDeCompressedStream)
             End Using

@@ -189,6 +189,13 @@ Public Class KitchenTests
             Assert.Equal(2, Printing.DeCompressDataSet(bytes).Tables(0).Rows.Count)
             Assert.True(printer.MakePrintingFileLocal(bytes))
         End Using
+        ' Compressed bytes that hold no data set are refused before any object in them is built.
+        Using ms As New MemoryStream
+            Using zip As New Compression.GZipStream(ms, Compression.CompressionMode.Compress)
+                Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(zip, New List(Of String) From {"KChef"})
+            End Using
+            Assert.Throws(Of Runtime.Serialization.SerializationException)(Function() printer.MakePrintingFileLocal(ms.ToArray()))
+        End Using
         Dim files = Spooled()
         Assert.Equal({"FR6KChef/BarPrn.K78.1.dxt", "FR6KChef/BarPrn.K78.1.txt", "FR6KChef/GrillPrn.K77.1.txt", "FR6KPOS/KBillPrn.T0.1.txt"}, files.Keys.OrderBy(Function(k) k))
         For Each row As DataRow In kotData.Rows
