@@ -599,6 +599,8 @@ Public Class clsXmlUtility
                 strWhereValueValue = "Month(VoucherDate) = Month(@VoucherDate) AND Year(VoucherDate) = Year(@VoucherDate)"
             Case "Daily"
                 strWhereValueValue = "CONVERT(Char(10), VoucherDate, 102) = CONVERT(char(10), convert(datetime, @VoucherDate), 102) "
+            Case Else
+                strWhereValueValue = "1 = 1"
         End Select
         MyStringBuilder = New StringBuilder
         If strType = "Yearly" Then

@@ -1106,6 +1106,8 @@ Public Class clsXmlUtility
                 strMonthYear = "Month(VoucherDate) = Month(@VoucherDate) AND Year(VoucherDate) = Year(@VoucherDate)"
             Case "Daily"
                 strMonthYear = "CONVERT(Char(10), VoucherDate, 101) = CONVERT(char(10), convert(datetime, @VoucherDate), 101) "
+            Case Else
+                strMonthYear = "1 = 1"
         End Select
 
         strBuilder = New StringBuilder

@@ -20,13 +20,13 @@ Public Class GeneratorOutboxTests
     Public Sub GeneratorsNumberOnFromTheRowsAndARollbackKeepsNothing()
         TestDb.Exec("DELETE FROM AutoNumber WHERE TableName = N'SaleHeader'; INSERT INTO AutoNumber (TableName, FieldName, LastNumber) VALUES (N'SaleHeader', N'SerialNumber', 41);" &
             " DELETE FROM Server; INSERT INTO Server (LocationID, DatabaseVersion, MLGUID) VALUES (1, 3, N'G1');" &
-            " DELETE FROM VoucherMaster WHERE VoucherID BETWEEN 901 AND 903; DELETE FROM FormatMaster WHERE FormatID BETWEEN 901 AND 903;" &
-            " INSERT INTO VoucherMaster (VoucherID, Prefix, StartingNumber, NumberSystemID) VALUES (901, N'Y', 100, 901), (902, N'M', 1, 902), (903, N'D', 1, 903);" &
-            " INSERT INTO FormatMaster (FormatID, FormatType) VALUES (901, N'Yearly'), (902, N'Monthly'), (903, N'Daily');" &
-            " DELETE FROM SaleHeader WHERE VoucherID BETWEEN 901 AND 903;" &
+            " DELETE FROM VoucherMaster WHERE VoucherID BETWEEN 901 AND 904; DELETE FROM FormatMaster WHERE FormatID BETWEEN 901 AND 904;" &
+            " INSERT INTO VoucherMaster (VoucherID, Prefix, StartingNumber, NumberSystemID) VALUES (901, N'Y', 100, 901), (902, N'M', 1, 902), (903, N'D', 1, 903), (904, N'C', 1, 904);" &
+            " INSERT INTO FormatMaster (FormatID, FormatType) VALUES (901, N'Yearly'), (902, N'Monthly'), (903, N'Daily'), (904, N'Continuous');" &
+            " DELETE FROM SaleHeader WHERE VoucherID BETWEEN 901 AND 904;" &
             " INSERT INTO SaleHeader (SerialNumber, VoucherID, VoucherDate, VchNumber, VchIDYMD, CreateLocationID) VALUES" &
             " (1.0001, 901, '2024-05-01', 100, N'', 1), (2.0002, 901, '2024-05-01', 300, N'', 2), (3.0001, 901, '2024-03-31', 250, N'', 1)," &
-            " (4.0001, 902, '2024-06-10', 7, N'', 1), (5.0001, 902, '2024-05-31', 9, N'', 1), (6.0001, 903, '2024-06-20 09:30', 3, N'', 1), (7.0001, 903, '2024-06-21', 5, N'', 1);" &
+            " (4.0001, 902, '2024-06-10', 7, N'', 1), (5.0001, 902, '2024-05-31', 9, N'', 1), (6.0001, 903, '2024-06-20 09:30', 3, N'', 1), (7.0001, 903, '2024-06-21', 5, N'', 1), (8.0001, 904, '2023-01-05', 60, N'', 1);" &
             " DELETE FROM ProductChildMaster WHERE ProductID IN (N'XP1', N'XP2');" &
             " INSERT INTO ProductChildMaster (ProductChildID, ProductID, ChildID, LocationCode, Field1) VALUES (N'XP10009L1', N'XP1', N'0009', N'L1', N'red')")
         Using con As New SqlConnection(TestDb.ConnectionString)
@@ -38,6 +38,8 @@ Public Class GeneratorOutboxTests
             ' Memo numbers: this location's highest in the year / month / day (or VoucherMaster's starting number) + 1
             Dim memo = Function(v As Integer) clsXmlUtility.GenerateMemoID(con, "SaleHeader", v, "2024-06-20", "2024-06-20", tr, "2024-04-01", "2025-03-31")
             Assert.Equal({101, 8, 4}, {memo(901), memo(902), memo(903)})
+            ' Any other format type numbers on from every earlier voucher, whatever its date
+            Assert.Equal(61, memo(904))
             Run(con, tr, "INSERT INTO SaleHeader (SerialNumber, VoucherID, VoucherDate, VchNumber, CreateLocationID) VALUES (42.0001, 901, '2024-06-20', 101, 1)")
             Assert.Equal(102, memo(901))
             ' Child IDs: the matching row's ID marked Old, else the product's highest at the location + 1
