@@ -539,9 +539,14 @@ Public Class clsXmlUtility
                         command.ExecuteNonQuery()
 
                     Case "sp"
+                        sExporOutBoxTableName = e.Attribute("Table").Value
+                        command = sqlConnection.CreateCommand()
                         command.CommandType = CommandType.StoredProcedure
                         command.CommandTimeout = 0
                         command.CommandText = sExporOutBoxTableName
+                        command.Transaction = mytransaction
+                        AddParValue(e, command, sqlConnection, sExporOutBoxTableName, mytransaction, hashTable)
+                        command.ExecuteNonQuery()
                         flgIsReplicationSP = True
 
                     Case "sql"
