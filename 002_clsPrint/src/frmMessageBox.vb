@@ -220,8 +220,8 @@ Public Class frmMessageBox
 
 #Region "User defined Functions"
     ''' <summary>
-    ''' Print-error layout with Now, 1 Min and 5 Min buttons. In this mode every button closes
-    ''' without writing GLOBAL_iMsgBoxResult, so it keeps its earlier value.
+    ''' Print-error layout with Now, 1 Min and 5 Min buttons. The buttons close with
+    ''' GLOBAL_iMsgBoxResult set to the minutes chosen: 0, 1 or 5.
     ''' </summary>
     Private Sub CreateErrorMessage()
         lblCaption.Top = 1
@@ -747,6 +747,7 @@ Public Class frmMessageBox
             mCloseAllowed = True
             Me.Close()
         ElseIf OpenType = 1 Then
+            GLOBAL_iMsgBoxResult = 0
             mCloseAllowed = True
             Me.Close()
         ElseIf OpenType = 2 Then
@@ -766,6 +767,7 @@ Public Class frmMessageBox
             mCloseAllowed = True
             Me.Close()
         ElseIf OpenType = 4 Then
+            GLOBAL_iMsgBoxResult = fusMessageBoxResult.fusRetry
             mCloseAllowed = True
             Me.Close()
         End If
@@ -776,8 +778,8 @@ Public Class frmMessageBox
     End Sub
 
     ''' <summary>
-    ''' In mode 4 this button has no action, so only button 1 closes the disconnection dialog. Mode
-    ''' 4 sets no result for either button.
+    ''' In mode 4 this is Exit: the disconnection dialog closes with fusExit, where Retry gives
+    ''' fusRetry.
     ''' </summary>
     Private Sub cmdButton2_Click()
 
@@ -786,6 +788,7 @@ Public Class frmMessageBox
             mCloseAllowed = True
             Me.Close()
         ElseIf OpenType = 1 Then
+            GLOBAL_iMsgBoxResult = 1
             mCloseAllowed = True
             Me.Close()
         ElseIf OpenType = 2 Then
@@ -797,7 +800,9 @@ Public Class frmMessageBox
             mCloseAllowed = True
             Me.Close()
         ElseIf OpenType = 4 Then
-            'Do nothing
+            GLOBAL_iMsgBoxResult = fusMessageBoxResult.fusExit
+            mCloseAllowed = True
+            Me.Close()
         ElseIf OpenType = 5 Then
             GLOBAL_iMsgBoxResult = 11
             mCloseAllowed = True
@@ -816,6 +821,7 @@ Public Class frmMessageBox
             mCloseAllowed = True
             Me.Close()
         ElseIf OpenType = 1 Then
+            GLOBAL_iMsgBoxResult = 5
             mCloseAllowed = True
             Me.Close()
         ElseIf OpenType = 5 Then

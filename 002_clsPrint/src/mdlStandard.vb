@@ -119,6 +119,7 @@ Public Module mdlStandard
             frmMessage.OpenType = MessageType.ServerDisconnect
             frmMessage.Tag = "Server Disco"
             frmMessage.ShowDialog()
+            If GLOBAL_iMsgBoxResult = fusMessageBoxResult.fusExit Then Environment.Exit(0)
         End While
     End Sub
 

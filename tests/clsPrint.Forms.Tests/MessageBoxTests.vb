@@ -29,6 +29,27 @@ Public Class MessageBoxTests
     End Sub
 
     <Fact>
+    Public Sub PrintErrorAndDisconnectionDialogsReturnTheButtonPressed()
+        ' The second button: 1 Min in the print error dialog, Exit in the disconnection dialog.
+        Dim results As New List(Of Integer)
+        For Each mode In {MessageType.PrintingError, MessageType.ServerDisconnect}
+            GLOBAL_iMsgBoxResult = -1
+            Dim retry As Timer = Nothing
+            Dim waiting = WhenShown(Function(f) TypeOf f Is frmMessageBox AndAlso f.Text <> "",
+                                    Sub(f)
+                                        CType(f.Controls("cmdButton2"), Button).PerformClick()
+                                        ' Should the dialog stay open, its first button closes it, so the test fails rather than waits.
+                                        retry = WhenShown(Function(g) g Is f AndAlso g.Visible, Sub(g) CType(g.Controls("cmdButton1"), Button).PerformClick())
+                                    End Sub)
+            Call New frmMessageBox With {.OpenType = mode, .Tag = "GrillPrinter~3"}.ShowDialog()
+            waiting.Dispose()
+            retry?.Dispose()
+            results.Add(GLOBAL_iMsgBoxResult)
+        Next
+        Assert.Equal({1, fusMessageBoxResult.fusExit}, results)
+    End Sub
+
+    <Fact>
     Public Sub CheckConnectionShowsTheRetryDialogUntilTheServerIsBack()
         ' A SQL Server stand-in of its own, on a free port, so stopping it disturbs nothing else.
         Dim bin = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/SqlServer/bin/Debug/net48"))
