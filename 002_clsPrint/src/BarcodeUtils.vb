@@ -20,7 +20,7 @@ Public Class BarcodeUtils
     ''' the file. Returns "" on any failure, such as data the chosen format cannot encode.
     ''' </summary>
     Public Shared Function GetBarcodeFile(barcodeData As String, type As BarcodeType, Optional oriantation As BarcodeOriantation = BarcodeOriantation.Horizontal) As String
-        Dim fName As String = Path.GetTempFileName() + ".png"
+        Dim fName As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".png")
         Try
             Select Case type
                 Case BarcodeType.Code128

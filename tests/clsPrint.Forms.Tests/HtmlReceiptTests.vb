@@ -58,6 +58,8 @@ Public Class HtmlReceiptTests
         Using upright As Image = Image.FromFile(code39)
             Assert.Equal(New Size(110, 420), upright.Size)
         End Using
+        ' Only the PNG is written: no empty file is left beside it.
+        Assert.False(File.Exists(code128.Substring(0, code128.Length - 4)))
         ' Data outside the code's character set gives no file.
         Assert.Equal("", BarcodeUtils.GetBarcodeFile("TEA €", BarcodeUtils.BarcodeType.Code39))
     End Sub
